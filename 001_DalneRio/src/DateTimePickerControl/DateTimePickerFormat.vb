@@ -1,0 +1,9 @@
+Namespace DateTimePickerControl
+    ''' <summary>
+    ''' Brackets let the keywords Long and Short serve as member names.
+    ''' </summary>
+    Public Enum DateTimePickerFormat
+        [Long]
+        [Short]
+    End Enum
+End Namespace

@@ -1,0 +1,814 @@
+Namespace EVRAFEN.Controls
+    Public Class CustomizedGrid
+        Friend Diff As Integer
+        Private Structure SupGridColumn
+            Public ColumnWith As Integer
+            Public ColumnLeft As Integer
+            Public HeaderText As String
+            Public ColumnIndex As Integer
+        End Structure
+        Private Structure SupGridItem
+            Public CellTop As Integer
+            Public CellWith As Integer
+            Public CellText As String
+            Public LineIndex As Integer
+            Public ColumnIndex As Integer
+            Public IconValue As Boolean
+        End Structure
+        Private Structure SupGridLine
+            Public LineIndex As Integer
+            Public LineTop As Integer
+            Public DataIndex As Integer
+        End Structure
+        Private Structure grIcons
+            Public Icn As Bitmap
+            Public imAttr As System.Drawing.Imaging.ImageAttributes
+        End Structure
+
+
+        ''' <summary>
+        ''' Cells live in one flat array in row-major order. Paint, hit-test, selection and
+        ''' SelectedItemValue all find a cell as line * columnCount + column, so every line needs
+        ''' one item per column, added column by column and line by line.
+        ''' </summary>
+        Friend Class MyGrid
+            Inherits System.Windows.Forms.Control
+
+            Public Event TableHeightResize()
+            Public Event ColumnResize()
+            Public Event LineClick(ByVal e As System.Windows.Forms.MouseEventArgs)
+            Public Event ChangeVerticalScrol()
+
+            Dim SelMousePos As Point
+            Dim PrevSel As Rectangle
+            Public LeftPad As Integer
+            Public FirstItemToDisplay As Integer
+            Public LastItemToDisplay As Integer
+
+            Dim Icons() As grIcons
+            Dim IcnIndex As Integer
+
+            Dim Item() As SupGridItem
+            Dim Column() As SupGridColumn
+            Dim Line() As SupGridLine
+
+            Dim yCor As Integer
+            Dim Hgt As Integer
+
+            Dim i As Integer
+            Dim CurBrushInd As Integer
+            Dim ColumnIndex As Integer
+            Dim LineIndex As Integer
+
+            Public MainColor As Color
+            Public AltColor As Color
+            Public SelColor As Color
+            Public SelTextColor As Color
+            Public TextColor As Color
+            Public HeadersColor As Color
+            Public HeadersBorderColor As Color
+            Public HeadersTextColor As Color
+            Public DisplayHeaders As Boolean
+            Public Lines As Integer
+            ''' <summary>
+            ''' -1 means no line is selected.
+            ''' </summary>
+            Public SelectedLine As Integer = -1
+            Public PrevoiusWith As Integer
+
+            Dim DragColumn As Boolean
+            Dim PickedColumn As Integer
+            Dim DragLine As Integer
+            Dim MousePressed As Boolean
+            Dim asm As Reflection.Assembly = Reflection.Assembly.GetExecutingAssembly
+
+            Dim MyBitMap As System.Drawing.Bitmap
+            Dim imAttr As System.Drawing.Imaging.ImageAttributes
+
+            Sub New(ByVal FirstItem As Integer, ByVal LastItem As Integer, ByVal LineHeight As Integer)
+                Me.FirstItemToDisplay = FirstItem
+                Me.LastItemToDisplay = LastItem
+                Me.Hgt = LineHeight
+                Me.yCor = 0
+                Me.MainColor = Color.White
+                Me.AltColor = Color.White
+                Me.TextColor = Color.Black
+                Me.DisplayHeaders = True
+                Me.HeadersColor = Color.Silver
+                Me.HeadersTextColor = Color.Black
+                Me.HeadersBorderColor = Color.Black
+                Me.SelColor = Color.DarkBlue
+                Me.SelTextColor = Color.Gold
+                Me.IcnIndex = 1
+            End Sub
+            Public Function AddIcon(ByVal Image As Bitmap)
+                Me.IcnIndex = Me.IcnIndex + 1
+                ' IcnIndex starts at 1, so the first added icon lands at index 1 and index 0 is
+                ' never filled. Icon cells must therefore use indexes from 1 upward.
+                ReDim Preserve Me.Icons(IcnIndex)
+                MyBitMap = Image
+                imAttr = New System.Drawing.Imaging.ImageAttributes
+                ' The top-left pixel's colour becomes transparent when the icon is drawn.
+                imAttr.SetColorKey(MyBitMap.GetPixel(0, 0), MyBitMap.GetPixel(0, 0))
+                Me.Icons(Me.IcnIndex - 1).Icn = MyBitMap
+                Me.Icons(Me.IcnIndex - 1).imAttr = imAttr
+            End Function
+            Public ReadOnly Property TableWith() As Integer
+                Get
+                    Dim j As Integer
+                    Dim RetValue As Object
+                    For j = 0 To UBound(Me.Column)
+                        RetValue = RetValue + Me.Column(j).ColumnWith
+                    Next
+                    Return CInt(RetValue)
+                End Get
+            End Property
+            ''' <summary>
+            ''' Valid only while a line is selected, because SelectedLine starts at -1.
+            ''' </summary>
+            Public ReadOnly Property LineDataIndex() As Integer
+                Get
+                    Return Me.Line(Me.SelectedLine).DataIndex
+                End Get
+            End Property
+            Default Public ReadOnly Property SelectedItemValue(ByVal iCol As Integer) As Object
+                Get
+                    Dim ItemIndex As Integer = Me.SelectedLine * (UBound(Me.Column) + 1) + iCol
+                    Return Me.Item((ItemIndex)).CellText
+                End Get
+            End Property
+            ''' <summary>
+            ''' Items are appended in call order. Their position in the array, not ColumnNum or
+            ''' LineNum, decides where they are laid out.
+            ''' </summary>
+            Public Function AddItem(ByVal Value As String, ByVal ColumnNum As Integer, ByVal LineNum As Integer, ByVal IsIcon As Boolean)
+                Me.i = Me.i + 1
+                ReDim Preserve Me.Item(Me.i - 1)
+                Me.Item(Me.i - 1).LineIndex = LineNum
+                Me.Item(Me.i - 1).ColumnIndex = ColumnNum
+                Me.Item(Me.i - 1).CellText = Value
+                Me.Item(Me.i - 1).IconValue = IsIcon
+            End Function
+            Public Function AddColumn(ByVal Title As String, ByVal WithValue As Integer)
+                Me.ColumnIndex = Me.ColumnIndex + 1
+                ReDim Preserve Me.Column(Me.ColumnIndex - 1)
+                Me.Column(Me.ColumnIndex - 1).ColumnWith = WithValue
+                Me.Column(Me.ColumnIndex - 1).HeaderText = Title
+                ' The left edge is the sum of all earlier widths. Widths 80 and 120 give lefts 0,
+                ' 80 and 200.
+                If (Me.ColumnIndex - 1) > 0 Then
+                    Me.Column(Me.ColumnIndex - 1).ColumnLeft = Me.Column(Me.ColumnIndex - 2).ColumnLeft + Me.Column(Me.ColumnIndex - 2).ColumnWith
+                Else
+                    Me.Column(Me.ColumnIndex - 1).ColumnLeft = 0
+                End If
+            End Function
+            Public Function AddLine(ByVal LineIndex As Integer, ByVal DataIndex As Integer)
+                ' LineTop always advances by 15 pixels, whatever line height the grid was built
+                ' with.
+                Me.yCor = Me.yCor + 15
+                Me.Lines = Me.Lines + 1
+                LineIndex = LineIndex + 1
+                ' ReDim Preserve sizes the array from the given index. Adding a lower index after
+                ' a higher one drops the higher entries.
+                ReDim Preserve Me.Line(LineIndex - 1)
+                Me.Line(LineIndex - 1).LineIndex = LineIndex
+                Me.Line(LineIndex - 1).LineTop = Me.yCor
+                Me.Line(LineIndex - 1).DataIndex = DataIndex
+            End Function
+            Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
+                Dim LineBrush As New SolidBrush(Me.MainColor)
+                Dim AltLineBrush As New SolidBrush(Me.AltColor)
+                Dim CurBrush As SolidBrush
+                Dim AscLine As Integer
+                Dim PaintedLin As Integer
+                Dim SelectionPen As New Pen(Color.Gray)
+                Dim TextBr As New SolidBrush(Me.TextColor)
+                Dim Hoffset As Integer = 0
+
+                Dim i As Integer
+                Dim j As Integer
+                Dim CurPos As Integer = 0
+                Dim CurIndex As Integer = 0
+                Dim StartPos As Integer
+                Dim Itemwith As Integer
+                Dim l As Integer
+                Dim HdrBrush As New SolidBrush(Me.HeadersColor)
+                Dim HdrTextBrush As New SolidBrush(Me.HeadersTextColor)
+                Dim HdrPen As New Pen(Me.HeadersBorderColor)
+                Dim SelBr As New SolidBrush(Me.SelColor)
+                Dim SelTextBr As New SolidBrush(Me.SelTextColor)
+
+                Dim ErBrush As New SolidBrush(Color.Silver)
+                Dim gr As Graphics = e.Graphics
+                ' The background is cleared before the empty check, so a grid with no items still
+                ' paints as a plain silver area.
+                gr.FillRectangle(ErBrush, 0, 0, Me.Width, Me.Height)
+                ErBrush.Dispose()
+                If Me.i = 0 Then Return
+                If Me.DisplayHeaders = True Then
+                    ' Header height is 17 pixels, so rows begin below it. Without headers they
+                    ' begin at 0.
+                    PaintedLin = 17
+                    For i = 0 To UBound(Me.Column)
+                        ' This is the horizontal scroll walk. Only the first column is shifted by
+                        ' LeftPad. Each later column starts where the previous drawn width ended.
+                        ' With widths 80 and 120 and LeftPad 30, the first column draws 0..50 with
+                        ' its text at -30, and the second draws 50..170. The same walk appears in
+                        ' MouseDown and Selection, and all copies must stay identical or the hit
+                        ' areas drift from what is painted.
+                        If Me.Column(i).ColumnLeft = 0 Then
+                            StartPos = Me.Column(i).ColumnLeft
+                            AscLine = Me.Column(i).ColumnLeft - Me.LeftPad
+                            Itemwith = Me.Column(i).ColumnWith - Me.LeftPad
+                            CurPos = StartPos - Itemwith
+                        Else
+                            ' A positive CurPos means LeftPad went past the first column's width.
+                            ' That overflow is taken off this column's width.
+                            If CurPos > 0 Then
+                                StartPos = StartPos + Itemwith
+                                AscLine = StartPos
+                                Itemwith = Me.Column(i).ColumnWith - CurPos
+                                CurPos = StartPos - Itemwith
+                            Else
+                                StartPos = StartPos + Itemwith
+                                AscLine = StartPos
+                                Itemwith = Me.Column(i).ColumnWith
+                                CurPos = 0
+                            End If
+                        End If
+                        Dim rTes As New Rectangle(StartPos, 0, Itemwith, 17)
+                        Dim Tr As Rectangle = rTes
+                        gr.FillRectangle(HdrBrush, Tr)
+                        gr.DrawRectangle(HdrPen, Tr)
+                        gr.DrawString(Me.Column(i).HeaderText, New Font("Tahoma", 8.25, FontStyle.Bold), HdrTextBrush, CSng(AscLine) + 3.0!, CSng(Tr.Top) + 2.0!)
+                    Next
+                    CurPos = 0
+                End If
+                ' The visible item range comes from the row-major layout. With FirstItemToDisplay
+                ' 5 and 4 columns, drawing starts at item 20. The loop also stops at the end of
+                ' the item array.
+                Dim LastDrItem As Integer = Me.FirstItemToDisplay * (UBound(Me.Column) + 1)
+                Dim FirsDrItem As Integer = (Me.LastItemToDisplay - 1) * (UBound(Me.Column) + 1)
+
+                For j = LastDrItem To FirsDrItem
+                    If j > UBound(Me.Item) Then Exit For
+                    ' Colour alternation flips each time the line index changes between
+                    ' consecutive items. CurBrushInd is a field, so after scrolling the starting
+                    ' colour carries over from the previous paint.
+                    If j = 0 Then
+                        CurBrush = AltLineBrush
+                        Me.CurBrushInd = 0
+                    Else
+                        If Me.Item(j).LineIndex <> Me.Item(j - 1).LineIndex Then
+                            If Me.CurBrushInd = 0 Then
+                                CurBrush = LineBrush
+                                Me.CurBrushInd = 1
+                            Else
+                                CurBrush = AltLineBrush
+                                Me.CurBrushInd = 0
+                            End If
+                        End If
+                    End If
+                    ' Cells of the first displayed line stay at the top offset. Each later line
+                    ' moves down by one line height when its first cell is reached.
+                    If Item(j).LineIndex <> Me.FirstItemToDisplay Then
+                        If j <> 0 Then
+                            If Me.Item(j).LineIndex <> Me.Item(j - 1).LineIndex Then
+                                PaintedLin = PaintedLin + Me.Hgt
+                            End If
+                        End If
+                    End If
+                    If Me.Column(Me.Item(j).ColumnIndex).ColumnLeft = 0 Then
+                        StartPos = Me.Column(Me.Item(j).ColumnIndex).ColumnLeft
+                        AscLine = Me.Column(Me.Item(j).ColumnIndex).ColumnLeft - Me.LeftPad
+                        Itemwith = Me.Column(Me.Item(j).ColumnIndex).ColumnWith - Me.LeftPad
+                        CurPos = StartPos - Itemwith
+                    Else
+                        If CurPos > 0 Then
+                            StartPos = StartPos + Itemwith
+                            AscLine = StartPos
+                            Itemwith = Me.Column(Me.Item(j).ColumnIndex).ColumnWith - CurPos
+                            CurPos = StartPos - Itemwith
+                        Else
+                            StartPos = StartPos + Itemwith
+                            AscLine = StartPos
+                            Itemwith = Me.Column(Me.Item(j).ColumnIndex).ColumnWith
+                            CurPos = 0
+                        End If
+                    End If
+                    Dim r As New Rectangle(StartPos, PaintedLin, Itemwith, Me.Hgt)
+                    Dim r1 As Rectangle = r
+                    ' For the selected line the fill is drawn after the border, so the selection
+                    ' colour covers the grey cell border.
+                    If Me.Item(j).LineIndex = Me.SelectedLine Then
+                        gr.DrawRectangle(SelectionPen, r1)
+                        gr.FillRectangle(SelBr, r1)
+                    Else
+                        gr.FillRectangle(CurBrush, r1)
+                        gr.DrawRectangle(SelectionPen, r1)
+                    End If
+                    If Me.Item(j).IconValue = False Then
+                        If Me.Item(j).LineIndex = Me.SelectedLine Then
+                            gr.DrawString(Me.Item(j).CellText, New Font("Tahoma", 8.25, FontStyle.Regular), SelTextBr, CSng(AscLine) + 3.0!, CSng(r1.Top) + 2.0!)
+                        Else
+                            gr.DrawString(Me.Item(j).CellText, New Font("Tahoma", 8.25, FontStyle.Regular), TextBr, CSng(AscLine) + 3.0!, CSng(r1.Top) + 2.0!)
+                        End If
+                    Else
+                        ' CellText of an icon cell is parsed with CInt as an index into Icons.
+                        ' Every icon is drawn at the size of the most recently added bitmap.
+                        e.Graphics.DrawImage(Me.Icons(CInt(Me.Item(j).CellText)).Icn, New Rectangle(AscLine + 3, r1.Y, Me.MyBitMap.Width, Me.MyBitMap.Height), 0, 0, Me.MyBitMap.Width, MyBitMap.Height, GraphicsUnit.Pixel, Me.Icons(CInt(Me.Item(j).CellText)).imAttr)
+                    End If
+                Next
+                CurPos = 0
+
+                ' Drawn after the cells, a zero-height rectangle gives the line under the headers
+                ' at y 17 on top of the row content.
+                If Me.DisplayHeaders = True Then
+                    For l = 0 To UBound(Me.Column)
+                        If Me.Column(l).ColumnLeft = 0 Then
+                            StartPos = Me.Column(l).ColumnLeft
+                            AscLine = Me.Column(l).ColumnLeft - Me.LeftPad
+                            Itemwith = Me.Column(l).ColumnWith - Me.LeftPad
+                            CurPos = StartPos - Itemwith
+                        Else
+                            If CurPos > 0 Then
+                                StartPos = StartPos + Itemwith
+                                AscLine = StartPos
+                                Itemwith = Me.Column(l).ColumnWith - CurPos
+                                CurPos = StartPos - Itemwith
+                            Else
+                                StartPos = StartPos + Itemwith
+                                AscLine = StartPos
+                                Itemwith = Me.Column(l).ColumnWith
+                                CurPos = 0
+                            End If
+                        End If
+                        Dim rTes As New Rectangle(StartPos, 17, Itemwith, 0)
+                        Dim Tr As Rectangle = rTes
+                        gr.DrawRectangle(New Pen(Me.HeadersBorderColor), Tr)
+                    Next
+                End If
+                ' These events fire on every paint, so the parent resizes its scroll bars each
+                ' time the grid redraws.
+                RaiseEvent ColumnResize()
+                RaiseEvent TableHeightResize()
+                LineBrush.Dispose()
+                AltLineBrush.Dispose()
+                TextBr.Dispose()
+                CurBrush.Dispose()
+                SelectionPen.Dispose()
+                HdrBrush.Dispose()
+                HdrTextBrush.Dispose()
+                HdrPen.Dispose()
+                gr.Dispose()
+            End Sub
+
+
+            Private Sub MyGrid_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
+                ' Any exception in this handler is swallowed and the click does nothing. An
+                ' example is UBound failing while no columns exist yet.
+                Try
+                    Dim TtpPoint As New Point(e.X, e.Y)
+                    Dim i As Integer
+                    Dim CurPos As Integer
+                    Dim i1 As Integer
+                    Dim StartPos As Integer
+                    Dim Tr As Rectangle
+                    Dim ItemWith As Integer
+
+                    If Me.DisplayHeaders = True Then
+                        For i = 0 To UBound(Me.Column)
+                            If Me.Column(i).ColumnLeft = 0 Then
+                                StartPos = Me.Column(i).ColumnLeft
+                                i1 = Me.Column(i).ColumnLeft - Me.LeftPad
+                                ItemWith = Me.Column(i).ColumnWith - Me.LeftPad
+                                CurPos = StartPos - ItemWith
+                            Else
+                                If CurPos > 0 Then
+                                    StartPos = StartPos + ItemWith
+                                    i1 = StartPos
+                                    ItemWith = Me.Column(i).ColumnWith - CurPos
+                                    CurPos = StartPos - ItemWith
+                                Else
+                                    StartPos = StartPos + ItemWith
+                                    i1 = StartPos
+                                    ItemWith = Me.Column(i).ColumnWith
+                                    CurPos = 0
+                                End If
+                            End If
+                            ' The resize grip is a 6-pixel-wide strip, 15 pixels tall, centred on
+                            ' the column's drawn right edge. The first matching column wins.
+                            Dim r As New Rectangle(StartPos + (ItemWith - 3), 0, 6, 15)
+                            Tr = r
+                            If Tr.Contains(TtpPoint.X, TtpPoint.Y) Then
+                                Dim br As New SolidBrush(Color.Black)
+                                ' The guide line is drawn straight onto the screen and is not
+                                ' kept. The next paint of that area removes it.
+                                Me.CreateGraphics.FillRectangle(br, TtpPoint.X, 0, 2, Me.Height)
+                                br.Dispose()
+                                Me.DragLine = TtpPoint.X
+                                Me.DragColumn = True
+                                Me.PickedColumn = i
+                                Exit For
+                            End If
+                        Next
+                    End If
+                    Me.SelMousePos = TtpPoint
+                    If Me.DragColumn = False Then
+                        'Se ho premuto sulla linea allora è un click e rimuovo l'eventuale selezione precedente
+                        SelClear(Me.SelectedLine)
+                        ' The old selection is invalidated before SelectedLine changes. That way
+                        ' the next paint restores its normal colours while Selection paints the
+                        ' new line at once.
+                        Dim j As Integer
+                        Dim YCor As Integer
+                        If Me.DisplayHeaders = True Then
+                            YCor = 17
+                        Else
+                            YCor = 0
+                        End If
+                        Dim FirsDrItem As Integer = Me.FirstItemToDisplay * (UBound(Me.Column) + 1)
+                        Dim LastDrItem As Integer = (Me.LastItemToDisplay - 1) * (UBound(Me.Column) + 1)
+                        For i = FirsDrItem To LastDrItem
+                            If i > UBound(Me.Item) Then Exit For
+                            If Me.Item(i).LineIndex <> Me.FirstItemToDisplay Then
+                                If i <> 0 Then
+                                    If Me.Item(i).LineIndex <> Me.Item(i - 1).LineIndex Then
+                                        YCor = YCor + Me.Hgt
+                                    End If
+                                End If
+                            End If
+                            Dim x As Integer = Me.Column(Item(i).ColumnIndex).ColumnLeft
+                            Dim w As Integer = Me.Column(Item(i).ColumnIndex).ColumnWith
+                            Dim y As Integer = YCor
+                            Dim h As Integer = Me.Hgt
+                            Dim r As New Rectangle(x, y, w, h)
+                            Dim r1 As Rectangle = r
+                            If r1.Contains(Me.SelMousePos.X, Me.SelMousePos.Y) Then
+                                Me.SelectedLine = Me.Item(i).LineIndex
+                                Dim Width As Integer = 0
+                                For j = 0 To UBound(Me.Column)
+                                    Width += Me.Column(j).ColumnWith
+                                Next
+                                Me.PrevSel = New Rectangle(0, y, Width, Me.Hgt)
+                                Me.Selection()
+                                ' LineClick is always reported as a single left click at the press
+                                ' point, whatever button was used.
+                                Dim Eargs As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, TtpPoint.X, TtpPoint.Y, 0)
+                                RaiseEvent LineClick(Eargs)
+                                Exit For
+                            End If
+                        Next
+                    End If
+                Catch ex As Exception
+                End Try
+            End Sub
+            ''' <summary>
+            ''' Paints the selected line directly through CreateGraphics instead of waiting for a
+            ''' repaint. OnPaint draws the same colours for the selected line, so the result
+            ''' survives later repaints.
+            ''' </summary>
+            Private Sub Selection()
+                Dim LastDrItem As Integer = Me.SelectedLine * (UBound(Me.Column) + 1)
+                Dim FirsDrItem As Integer = Me.SelectedLine * (UBound(Me.Column) + 1) + UBound(Me.Column)
+                Dim Gr As Graphics = Me.CreateGraphics
+                Dim LeftPad As Integer
+                Dim StartPos As Integer
+                Dim AscLine As Integer
+                Dim Itemwith As Integer
+                Dim SelBr As New SolidBrush(Me.SelColor)
+                Dim SelTextBr As New SolidBrush(Me.SelTextColor)
+
+                Dim j As Integer
+                Dim YCor As Integer
+                If Me.DisplayHeaders = True Then
+                    YCor = 17
+                Else
+                    YCor = 0
+                End If
+                For j = Me.FirstItemToDisplay To Me.SelectedLine
+                    If j <> Me.FirstItemToDisplay Then YCor = YCor + Me.Hgt
+                Next
+
+                For j = LastDrItem To FirsDrItem
+                    If j > UBound(Me.Item) Then Exit For
+                    ' Here the local LeftPad plays the role CurPos has in OnPaint. Me.LeftPad is
+                    ' still the scroll offset.
+                    If Me.Column(Me.Item(j).ColumnIndex).ColumnLeft = 0 Then
+                        StartPos = Me.Column(Me.Item(j).ColumnIndex).ColumnLeft
+                        AscLine = Me.Column(Me.Item(j).ColumnIndex).ColumnLeft - Me.LeftPad
+                        Itemwith = Me.Column(Me.Item(j).ColumnIndex).ColumnWith - Me.LeftPad
+                        LeftPad = StartPos - Itemwith
+                    Else
+                        If LeftPad > 0 Then
+                            StartPos = StartPos + Itemwith
+                            AscLine = StartPos
+                            Itemwith = Me.Column(Me.Item(j).ColumnIndex).ColumnWith - LeftPad
+                            LeftPad = StartPos - Itemwith
+                        Else
+                            StartPos = StartPos + Itemwith
+                            AscLine = StartPos
+                            Itemwith = Me.Column(Me.Item(j).ColumnIndex).ColumnWith
+                            LeftPad = 0
+                        End If
+                    End If
+                    Dim r As New Rectangle(StartPos, YCor, Itemwith, Me.Hgt)
+                    Dim r1 As Rectangle = r
+                    Gr.FillRectangle(SelBr, r1)
+                    If Me.Item(j).IconValue = False Then
+                        Gr.DrawString(Me.Item(j).CellText, New Font("Tahoma", 8.25, FontStyle.Regular), SelTextBr, CSng(AscLine) + 3.0!, CSng(r1.Top) + 2.0!)
+                    Else
+                        Gr.DrawImage(Me.Icons(CInt(Me.Item(j).CellText)).Icn, New Rectangle(AscLine + 3, r1.Y, Me.MyBitMap.Width, Me.MyBitMap.Height), 0, 0, Me.MyBitMap.Width, Me.MyBitMap.Height, GraphicsUnit.Pixel, Me.Icons(CInt(Me.Item(j).CellText)).imAttr)
+                    End If
+                Next
+                SelBr.Dispose()
+                SelTextBr.Dispose()
+                Gr.Dispose()
+            End Sub
+            Private Function SelClear(ByVal SelLine As Integer)
+                ' With no selection (-1) and a first visible line of 0 or more, nothing is
+                ' invalidated. The range check includes LastItemToDisplay.
+                If SelLine >= Me.FirstItemToDisplay AndAlso SelLine <= Me.LastItemToDisplay Then
+                    Dim j As Integer
+                    Dim YCor As Integer
+                    If Me.DisplayHeaders = True Then
+                        YCor = 17
+                    Else
+                        YCor = 0
+                    End If
+                    For j = Me.FirstItemToDisplay To SelLine
+                        If j <> Me.FirstItemToDisplay Then YCor = YCor + Me.Hgt
+                    Next
+
+
+                    Dim LastDrItem As Integer = SelLine * (UBound(Me.Column) + 1)
+                    Dim FirsDrItem As Integer = SelLine * (UBound(Me.Column) + 1) + UBound(Me.Column)
+                    For j = LastDrItem To FirsDrItem
+                        If j <= UBound(Me.Item) Then
+                            Dim x As Integer = Me.Column(Me.Item(j).ColumnIndex).ColumnLeft
+                            Dim w As Integer = Me.Column(Me.Item(j).ColumnIndex).ColumnWith
+                            Dim y As Integer = YCor
+                            Dim h As Integer = Me.Hgt
+                            Dim r As New Rectangle(x, y, w, h)
+                            Dim r1 As Rectangle = r
+                            Me.Invalidate(r1)
+                        End If
+                    Next
+                End If
+            End Function
+
+            Private Sub MyGrid_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
+                Dim ColumnBrush As New SolidBrush(Color.Black)
+                Dim TtpPoint As New Point(e.X, e.Y)
+                Dim gr As Graphics = Me.CreateGraphics
+                If Me.DragColumn = True Then
+                    ' Invalidate only queues a repaint of the old guide strip. The new guide is
+                    ' drawn at once.
+                    Me.Invalidate(New Rectangle(Me.DragLine, 0, 2, Me.Height))
+                    gr.FillRectangle(ColumnBrush, TtpPoint.X, 0, 2, Me.Height)
+                    Me.DragLine = TtpPoint.X
+                End If
+                ColumnBrush.Dispose()
+                gr.Dispose()
+            End Sub
+            Private Sub MyGrid_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
+                Dim i As Integer
+                Dim TotWith As Integer = 1
+
+                If Me.DragColumn = True Then
+                    ' The new width is the distance from the column's on-screen left edge to the
+                    ' release point. With ColumnLeft 80, LeftPad 30 and release at x 170, the
+                    ' width becomes 170 - 50 = 120.
+                    Me.Column(Me.PickedColumn).ColumnWith = Me.DragLine - (Me.Column(Me.PickedColumn).ColumnLeft - Me.LeftPad)
+                    ' Every column right of the resized one is shifted so that each ColumnLeft
+                    ' stays the previous left plus the previous width.
+                    For i = Me.PickedColumn + 1 To UBound(Me.Column)
+                        Me.Column(i).ColumnLeft = Me.Column(i - 1).ColumnLeft + Me.Column(i - 1).ColumnWith
+                    Next
+                    Me.DragColumn = False
+
+                    For i = 0 To UBound(Me.Column)
+                        TotWith = TotWith + Me.Column(i).ColumnWith
+                    Next
+                    ' The control grows or shrinks to the table width plus 1 pixel, but never past
+                    ' PrevoiusWith, which the parent sets on resize.
+                    If TotWith <= Me.PrevoiusWith Then
+                        Me.Width = TotWith
+                    Else
+                        Me.Width = Me.PrevoiusWith
+                    End If
+                    Me.Invalidate(New Rectangle(0, 0, Me.Width, Me.Height))
+                End If
+            End Sub
+            Public Function ClearAllData()
+                Try
+                    ' Counters are reset before the arrays are cleared. If an array is still
+                    ' Nothing, Array.Clear throws and the catch ends the method, but the counters
+                    ' are already zero.
+                    Me.ColumnIndex = 0
+                    Me.i = 0
+                    Me.LineIndex = 0
+                    Me.Lines = 0
+                    Me.yCor = 0
+                    ' Array.Clear zeroes entries but keeps the array lengths. The next Add calls
+                    ' size the arrays again from the reset counters. Icons and SelectedLine are
+                    ' kept.
+                    Array.Clear(Me.Column, Me.Column.GetLowerBound(0), Me.Column.Length)
+                    Array.Clear(Me.Line, Me.Line.GetLowerBound(0), Me.Line.Length)
+                    Array.Clear(Me.Item, Me.Item.GetLowerBound(0), Me.Item.Length)
+                Catch ex As Exception
+
+                End Try
+            End Function
+
+        End Class
+
+
+        ''' <summary>
+        ''' Hosts a MyGrid with a vertical and a horizontal scroll bar. It forwards data calls,
+        ''' colours and clicks to the grid.
+        ''' </summary>
+        Public Class MySuperGrid
+            Inherits System.Windows.Forms.Control
+
+            Public Event hscr_Change()
+            Friend WithEvents MyVScr As System.Windows.Forms.VScrollBar
+            Public Event LineClick(ByVal e As System.Windows.Forms.MouseEventArgs)
+            Friend WithEvents MyHScr As System.Windows.Forms.HScrollBar
+            Friend WithEvents MyNewGrid As CustomizedGrid.MyGrid
+            Dim LineHgt As Integer
+
+            ReadOnly Property vscr_position() As Object
+                Get
+                    Return Me.MyVScr.Value
+                End Get
+            End Property
+            ReadOnly Property LineDataIndex() As Integer
+                Get
+                    Return Me.MyNewGrid.LineDataIndex
+                End Get
+            End Property
+            Property SLine() As Integer
+                Get
+                    Return Me.MyNewGrid.SelectedLine
+                End Get
+                Set(ByVal Value As Integer)
+                    Me.MyNewGrid.SelectedLine = Value
+                End Set
+            End Property
+            ''' <summary>
+            ''' LineHeight must be non-zero. It divides the control height in floating point, and
+            ''' CInt fails on an infinite or undefined result.
+            ''' </summary>
+            Sub New(ByVal LineHeight As Integer)
+                Me.LineHgt = LineHeight
+                Me.InitializeComponent()
+            End Sub
+            Private Sub InitializeComponent()
+                Me.MyNewGrid = New MyGrid(0, CInt(Me.Height / Me.LineHgt), Me.LineHgt)
+                Me.MyVScr = New System.Windows.Forms.VScrollBar
+                Me.MyHScr = New System.Windows.Forms.HScrollBar
+            End Sub
+            Private Sub MyVScr_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles MyVScr.ValueChanged
+                ' The view range is counted in lines. With Top 0, scroll value 45 and line height
+                ' 15, the first line is 3. CInt rounds the quotient to the nearest integer, with
+                ' halves going to the even number.
+                Me.MyNewGrid.FirstItemToDisplay = CInt((Me.Top + Me.MyVScr.Value) / Me.LineHgt)
+                Me.MyNewGrid.LastItemToDisplay = CInt((Me.Height + Me.Top + Me.MyVScr.Value) / Me.LineHgt)
+                Me.MyNewGrid.Invalidate()
+
+            End Sub
+            Private Sub MyHScr_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles MyHScr.ValueChanged
+                ' The horizontal scroll value is used directly as a pixel offset.
+                Me.MyNewGrid.LeftPad = Me.MyHScr.Value
+                Me.MyNewGrid.Invalidate()
+                RaiseEvent hscr_Change()
+            End Sub
+            Public Function AddItem(ByVal Value As String, ByVal ColumnNum As Integer, ByVal LineNum As Integer, ByVal IsIcon As Boolean)
+                Me.MyNewGrid.AddItem(Value, ColumnNum, LineNum, IsIcon)
+            End Function
+            Public Function AddColumn(ByVal Title As String, ByVal WithValue As Integer)
+                Me.MyNewGrid.AddColumn(Title, WithValue)
+            End Function
+            Public Function AddLine(ByVal LineIndex As Integer, ByVal DataIndex As Integer)
+                Me.MyNewGrid.AddLine(LineIndex, DataIndex)
+            End Function
+
+            Public Function AddIcon(ByVal Image As Bitmap)
+                Me.MyNewGrid.AddIcon(Image)
+            End Function
+            Private Sub MySuperGrid_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Resize
+                ' The grid is inset by 1 pixel inside the border and leaves 15 pixels on the right
+                ' and bottom for the scroll bars.
+                Me.MyNewGrid.Bounds = New Rectangle(1, 1, Me.Width - 16, Me.Height - 16)
+                Me.MyNewGrid.Parent = Me
+                Me.MyNewGrid.LastItemToDisplay = CInt(Me.Height / Me.LineHgt)
+                Me.MyNewGrid.PrevoiusWith = Me.MyNewGrid.Width
+                Me.MyVScr.Bounds = New Rectangle(Me.Width - 15, 0, 15, Me.Height)
+                Me.MyVScr.Minimum = 0
+                ' This maximum only lasts until the next grid paint, when TableHeightResize
+                ' recomputes it from the line count.
+                Me.MyVScr.Maximum = Me.MyNewGrid.Height + (Me.LineHgt * 2)
+                Me.MyVScr.SmallChange = Me.LineHgt
+                Me.MyVScr.LargeChange = Me.Height
+                Me.MyVScr.Parent = Me
+                Me.MyHScr.Bounds = New Rectangle(0, Me.Height - 15, Me.Width - 14, 15)
+                Me.MyHScr.Parent = Me
+                Me.MyHScr.Minimum = 0
+                Me.MyHScr.Maximum = Me.Width - 15
+                Me.MyHScr.SmallChange = 10
+                Me.MyHScr.LargeChange = Me.Width - 15
+            End Sub
+            Public Property LineColor() As Color
+                Get
+                    Return Me.MyNewGrid.MainColor
+                End Get
+                Set(ByVal Value As Color)
+                    Me.MyNewGrid.MainColor = Value
+                End Set
+            End Property
+            Public Property AlternateLineColor() As Color
+                Get
+                    Return Me.MyNewGrid.AltColor
+                End Get
+                Set(ByVal Value As Color)
+                    Me.MyNewGrid.AltColor = Value
+                End Set
+            End Property
+            Public Property SelColor() As Color
+                Get
+                    Return Me.MyNewGrid.SelColor
+                End Get
+                Set(ByVal Value As Color)
+                    Me.MyNewGrid.SelColor = Value
+                End Set
+            End Property
+            Public Property TextColor() As Color
+                Get
+                    Return Me.MyNewGrid.TextColor
+                End Get
+                Set(ByVal Value As Color)
+                    Me.MyNewGrid.TextColor = Value
+                End Set
+            End Property
+            Public Property SelTextColor() As Color
+                Get
+                    Return Me.MyNewGrid.SelTextColor
+                End Get
+                Set(ByVal Value As Color)
+                    Me.MyNewGrid.SelTextColor = Value
+                End Set
+            End Property
+            Default Public ReadOnly Property SelectedItemValue(ByVal iCol As Integer) As Object
+                Get
+                    Return Me.MyNewGrid.SelectedItemValue(iCol)
+                End Get
+            End Property
+            Private Sub MySuperGrid_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+                Dim MyPen As New Pen(Color.Black)
+                e.Graphics.DrawRectangle(MyPen, 0, 0, Me.Width - 1, Me.Height - 1)
+                MyPen.Dispose()
+            End Sub
+            Private Sub MyNewGrid_ColumnResize() Handles MyNewGrid.ColumnResize
+                If Me.MyNewGrid.TableWith < (Me.Width - 14) Then
+                    ' The bar stays visible while the view is scrolled right, so it can still be
+                    ' scrolled back even after the table fits.
+                    If Me.MyNewGrid.LeftPad <= 0 Then
+                        Me.MyHScr.Visible = False
+                        Me.MyNewGrid.Height = Me.Height - 2
+                    End If
+                Else
+                    Me.MyHScr.Maximum = Me.MyNewGrid.TableWith
+                    Me.MyHScr.Visible = True
+                    Me.MyNewGrid.Height = Me.Height - 16
+                End If
+                RaiseEvent hscr_Change()
+            End Sub
+            Private Sub MyNewGrid_TableHeightResize() Handles MyNewGrid.TableHeightResize
+                ' Two extra lines of slack are added. 40 lines at 15 pixels give 600 + 30 = 630.
+                Me.MyVScr.Maximum = (Me.MyNewGrid.Lines * Me.LineHgt) + (Me.LineHgt * 2)
+                If Me.MyNewGrid.Lines * Me.LineHgt <= Me.Height - 2 Then
+
+
+                End If
+            End Sub
+            Public Function Clear()
+                Me.MyNewGrid.ClearAllData()
+                Me.MyNewGrid.Invalidate()
+                Me.MyNewGrid.LastItemToDisplay = CInt(Me.Height / Me.LineHgt)
+                Me.MyNewGrid.PrevoiusWith = Me.MyNewGrid.Width
+                ' Setting the value raises ValueChanged only if it changes, and that handler
+                ' recomputes the visible line range.
+                Me.MyVScr.Value = 0
+            End Function
+
+            Private Sub MyNewGrid_LineClick(ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyNewGrid.LineClick
+                ' Coordinates are moved out of grid space by adding the grid's offset and this
+                ' control's position.
+                Dim Eargs As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, e.X + Me.MyNewGrid.Left + Me.Left + 3, e.Y + Me.MyNewGrid.Top + Me.Top + 20, 0)
+                RaiseEvent LineClick(Eargs)
+            End Sub
+
+        End Class
+    End Class
+End Namespace
