@@ -188,7 +188,7 @@ Module Connection
     ''' </summary>
     Sub Main()
         Dim rk As OpenNETCF.Win32.RegistryKey
-        MyPath = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase())
+        MyPath = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location)
         FillLanguages()
         Dim Lch As Launch
         Try

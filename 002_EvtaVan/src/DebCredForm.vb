@@ -144,9 +144,9 @@ Public Class DebCredForm
             Dim SelSql As String = "SELECT AccID, AccDescr FROM TblAccounts ORDER BY AccDescr"
             Dim SelCmd As SqlCeCommand = New SqlCeCommand(SelSql, Connection.CnSQL)
             Dim DR As SqlCeDataReader = SelCmd.ExecuteReader
-            Dim ListItem As BVS.Utilities.ListItem
+            Dim ListItem As EVRAFEN.Utilities.ListItem
             While DR.Read
-                ListItem = New BVS.Utilities.ListItem(CType(DR.Item("AccDescr"), String), CType(DR.Item("AccID"), Integer))
+                ListItem = New EVRAFEN.Utilities.ListItem(CType(DR.Item("AccDescr"), String), CType(DR.Item("AccID"), Integer))
                 DebetCmb.Items.Add(ListItem)
             End While
             DR.Close()
@@ -172,11 +172,11 @@ Public Class DebCredForm
             ' The source account is left out, so source and target can never be the same account.
             Dim SelSql As String = "SELECT AccID, AccDescr FROM TblAccounts WHERE AccID <> @AccID ORDER BY AccDescr"
             Dim SelCmd As SqlCeCommand = New SqlCeCommand(SelSql, Connection.CnSQL)
-            SelCmd.Parameters.Add(New SqlCeParameter("@AccID", CType(DebetCmb.SelectedItem, BVS.Utilities.ListItem).ID))
+            SelCmd.Parameters.Add(New SqlCeParameter("@AccID", CType(DebetCmb.SelectedItem, EVRAFEN.Utilities.ListItem).ID))
             Dim DR As SqlCeDataReader = SelCmd.ExecuteReader
-            Dim ListItem As BVS.Utilities.ListItem
+            Dim ListItem As EVRAFEN.Utilities.ListItem
             While DR.Read
-                ListItem = New BVS.Utilities.ListItem(CType(DR.Item("AccDescr"), String), CType(DR.Item("AccID"), Integer))
+                ListItem = New EVRAFEN.Utilities.ListItem(CType(DR.Item("AccDescr"), String), CType(DR.Item("AccID"), Integer))
                 CreditCmb.Items.Add(ListItem)
             End While
             DR.Close()
@@ -201,8 +201,8 @@ Public Class DebCredForm
                 MessageBox.Show(GetControlText("DebCredForm", "MsgSelAccTo", CurrentLang), "Money Expert", MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1)
                 DebCredSaved = False
             Else
-                DebetValue = CType(Me.DebetCmb.SelectedItem, BVS.Utilities.ListItem).ID
-                CreditValue = CType(Me.CreditCmb.SelectedItem, BVS.Utilities.ListItem).ID
+                DebetValue = CType(Me.DebetCmb.SelectedItem, EVRAFEN.Utilities.ListItem).ID
+                CreditValue = CType(Me.CreditCmb.SelectedItem, EVRAFEN.Utilities.ListItem).ID
                 DebCredSaved = True
                 If isEditing Then
                     ' Only the edit layout turns the keyboard on, so only then is it turned off on

@@ -34,7 +34,7 @@ Public Class FrmAbout
 
 
     Private Sub BtnSavePass_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnSavePass.Click
-        Dim V As New BVS.Utilities.Zapischik.VvodParol("GuAvgaR4_5J", "SOFTWARE\Azr\Ak", "az", "k2j674hd93", Me.FldPass.Text)
+        Dim V As New EVRAFEN.Utilities.Zapischik.VvodParol("GuAvgaR4_5J", "SOFTWARE\Azr\Ak", "az", "k2j674hd93", Me.FldPass.Text)
         If V.AcceptPass Then
             MessageBox.Show(GetControlText("FrmAbout", "MsgRegOK", CurrentLang), "Money Expert", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1)
             PermitWork = True

@@ -98,7 +98,7 @@ Partial Public Class FrmMain
         ' failed.
         Register_Clear()
         Fill_Register()
-        OpenForm(Window.IDS.Reg, True)
+        OpenForm(FormID.Register, True)
     End Sub 'JF_EditRecord
 
 #Region "Events"
@@ -117,7 +117,7 @@ Partial Public Class FrmMain
     End Sub
 
     Private Sub BtnJFCancel_Click() Handles BtnJFCancel.Click
-        OpenForm(Window.IDS.Reg, True)
+        OpenForm(FormID.Register, True)
     End Sub
 
     Private Sub C_Button_Click() Handles C_Button.Click
@@ -294,7 +294,7 @@ Partial Public Class FrmMain
     End Sub
 
     Private Sub OpenEditAccount(ByVal sender As Object, ByVal e As EventArgs)
-        OpenForm(Window.IDS.EditAcc, False)
+        OpenForm(FormID.Edit_Account, False)
         ' Remembering the AccID lets Accounts_Load reselect this line after the save.
         SelAccLine = AccGrid.LineDataIndex
         OpBalTxt.Text = NumberToNumbTxtBox(AccGrid.SelectedItemValue(1)).Value
@@ -316,16 +316,16 @@ Partial Public Class FrmMain
     Private Sub OpenNewAccount(ByVal sender As Object, ByVal e As EventArgs)
         ' A new account has no line to reselect.
         SelAccLine = 0
-        OpenForm(Window.IDS.AddAcc, False)
+        OpenForm(FormID.Add_Account, False)
         AccTxt.Text = ""
     End Sub
     Private Sub OpenRegister(ByVal sender As Object, ByVal e As EventArgs)
         AccountSelected = AccGrid.LineDataIndex
-        OpenForm(Window.IDS.Reg, True)
+        OpenForm(FormID.Register, True)
     End Sub
     Private Sub OpenReport(ByVal sender As Object, ByVal e As EventArgs)
         AccountSelected = AccGrid.LineDataIndex
-        OpenForm(Window.IDS.AccRev, True)
+        OpenForm(FormID.Account_1_1, True)
     End Sub
 
     Private Sub AccGrid_LineClick(ByVal e As System.Windows.Forms.MouseEventArgs) Handles AccGrid.LineClick
@@ -491,7 +491,7 @@ Partial Public Class FrmMain
     End Sub
 
     Private Sub BtnAccCancel_Click() Handles BtnAccCancel.Click
-        OpenForm(Window.IDS.Acc, True)
+        OpenForm(FormID.Accounts, True)
     End Sub
 
     Private Sub AddAccount()
@@ -537,7 +537,7 @@ Partial Public Class FrmMain
         End Try
         Accounts_Clear()
         Fill_Accounts()
-        OpenForm(Window.IDS.Acc, True)
+        OpenForm(FormID.Accounts, True)
 
     End Sub
 
@@ -580,7 +580,7 @@ Partial Public Class FrmMain
         End Try
         Accounts_Clear()
         Fill_Accounts()
-        OpenForm(Window.IDS.Acc, True)
+        OpenForm(FormID.Accounts, True)
     End Sub
 
     Private Sub AccC_Button_Click() Handles AccC_Button.Click

@@ -5,5 +5,7 @@ Namespace DateTimePickerControl
     Public Enum DateTimePickerFormat
         [Long]
         [Short]
+        ShortDate
+        ddMMyyyy
     End Enum
 End Namespace
