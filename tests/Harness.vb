@@ -40,7 +40,8 @@ Public Module Harness
         Try
             Return m.Invoke(target, If(args.Length = 0 AndAlso m.GetParameters().Length = 2, New Object() {Nothing, EventArgs.Empty}, args))
         Catch ex As TargetInvocationException
-            Throw ex.InnerException
+            Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex.InnerException).Throw()
+            Return Nothing
         End Try
     End Function
 
@@ -80,8 +81,8 @@ Public Module Harness
                 Messages.Add(CStr(f.GetType().GetField("msgbox_text", Flags).GetValue(f)))
                 Dim wanted As DialogResult = If(Answers.Count > 0 AndAlso TypeOf Answers.Peek() Is DialogResult, DirectCast(Answers.Dequeue(), DialogResult), DialogResult.None)
                 Dim buttons As List(Of Button) = f.Controls.OfType(Of Button)().ToList()
-                Dim chosen As Button = buttons.Find(Function(b) b.DialogResult = wanted)
-                If chosen Is Nothing Then chosen = buttons.Find(Function(b) b.DialogResult = DialogResult.OK OrElse b.DialogResult = DialogResult.Yes)
+                Dim chosen As Button = buttons.Find(Function(b) b.Text.Replace("&", "") = wanted.ToString())
+                If chosen Is Nothing Then chosen = buttons.Find(Function(b) b.Text.Replace("&", "") = "OK" OrElse b.Text.Replace("&", "") = "Yes")
                 chosen.PerformClick()
             End If
         Next

@@ -305,7 +305,8 @@ Partial Public Class FrmMain
                         NavPan.Invalidate()
                     Else
 
-                        MyMenu.MenuItems.Remove(MnAccounts)
+                        ' Mono's Remove throws for an item that the menu does not hold.
+                        If MyMenu.MenuItems.Contains(MnAccounts) Then MyMenu.MenuItems.Remove(MnAccounts)
                         BalLab.Text = ""
                         BalHeadLab.Text = ""
                         NavPan.Invalidate()
