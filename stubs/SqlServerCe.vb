@@ -253,9 +253,11 @@ Namespace System.Data.SqlServerCe
             Return If(t Is GetType(Long), GetType(Integer), t)
         End Function
 
+        ' Money comes back with SQL CE's four decimals.
         Public Function GetValue(ByVal i As Integer) As Object
             Dim v As Object = Inner.GetValue(i)
             If TypeOf v Is Long Then Return CInt(v)
+            If TypeOf v Is Decimal Then Return Decimal.Round(CDec(v), 4) + New Decimal(0, 0, 0, False, 4)
             Return v
         End Function
 

@@ -1,14 +1,5 @@
 <TestFixture, Apartment(Threading.ApartmentState.STA)>
 Public Class AccountTests
-    Friend Shared Sub AddAccount(ByVal main As FrmMain, ByVal name As String, ByVal opening As String, ByVal positive As Boolean)
-        Run(main, "AccBtn_Click")
-        Run(main, "OpenNewAccount")
-        main.AccTxt.Text = name
-        main.OpBalTxt.Text = opening
-        main.NegPos.Checked = positive
-        Run(main, "BtnAccSave_Click")
-    End Sub
-
     <Test>
     Public Sub AccountsAreAddedEditedAndDeleted()
         Dim main As FrmMain = StartMain()

@@ -1,4 +1,5 @@
 Imports System.Reflection
+Imports System.Linq
 
 ''' <summary>
 ''' Starts FrmMain on a fresh data folder and registry, calls its handlers as the program's events
@@ -72,6 +73,91 @@ Public Module Harness
         Return rows
     End Function
 
+    Public Sub AddAccount(ByVal main As FrmMain, ByVal name As String, ByVal opening As String, ByVal positive As Boolean)
+        Run(main, "AccBtn_Click")
+        Run(main, "OpenNewAccount")
+        main.AccTxt.Text = name
+        main.OpBalTxt.Text = opening
+        main.NegPos.Checked = positive
+        Run(main, "BtnAccSave_Click")
+    End Sub
+
+    ' Chooses the icon as the user does: a tap opens the selector, a tap on a cell picks it.
+    Public Sub ChooseIcon(ByVal main As FrmMain, ByVal iconId As Integer)
+        Dim down As MethodInfo = GetType(Control).GetMethod("OnMouseDown", Flags)
+        down.Invoke(main.ImSel, New Object() {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+        Dim i As Integer = iconId - 1
+        down.Invoke(main.ImSel, New Object() {New MouseEventArgs(MouseButtons.Left, 1, 5 + 21 * (i Mod 5), 5 + 21 * (i \ 5), 0)})
+    End Sub
+
+    Public Sub AddBudget(ByVal main As FrmMain, ByVal name As String, ByVal iconId As Integer)
+        Run(main, "BudBtn_Click")
+        Run(main, "OpenNewBudget")
+        main.BudTxt.Text = name
+        ChooseIcon(main, iconId)
+        Run(main, "BtnBudSave_Click")
+    End Sub
+
+    Public Sub Choose(ByVal box As ComboBox, ByVal text As String)
+        For i As Integer = 0 To box.Items.Count - 1
+            If box.Items(i).ToString() = text Then
+                box.SelectedIndex = i
+                Return
+            End If
+        Next
+        Throw New ArgumentException(text & " is not in the list")
+    End Sub
+
+    ' kind: "Income", "Expense" or "Transfer".
+    Public Sub AddType(ByVal main As FrmMain, ByVal name As String, ByVal budget As String, ByVal kind As String)
+        Run(main, "TrBtn_Click")
+        Run(main, "OpenNewTransactionType")
+        main.MyTxt1.Text = name
+        Choose(main.BudCmb, budget)
+        Choose(main.TypeCmb, kind)
+        Run(main, "BtnTrSave_Click")
+    End Sub
+
+    ' Picks the account in the register's accounts menu.
+    Public Sub SelectAccount(ByVal main As FrmMain, ByVal name As String)
+        Run(main, "JfBtn_Click")
+        For Each item As MenuItem In main.MnAccounts.MenuItems
+            If item.Text = name Then
+                item.PerformClick()
+                Return
+            End If
+        Next
+        Assert.That(main.MnAccounts.Text, [Is].EqualTo("< " & name & " >"))
+    End Sub
+
+    Public Sub AddEntry(ByVal main As FrmMain, ByVal day As Date, ByVal budget As String, ByVal type As String, ByVal sum As String, ByVal positive As Boolean)
+        Run(main, "OpenNewTransaction")
+        DirectCast(GetField(main, "pickStAR"), DalneRio.DateTimePickerControl.DateTimePicker).Value = day
+        Choose(main.BudCmb, budget)
+        Choose(main.TransCmb, type)
+        main.SumTxt.Text = sum
+        main.NegPos.Checked = positive
+        Run(main, "BtnJFSave_Click")
+    End Sub
+
+    ' The register's lines as the grid holds them: date, description, sum.
+    Public Function GridLines(ByVal grid As DalneRio.EVRAFEN.Controls.CustomizedGrid.MySuperGrid, ByVal ParamArray columns() As Integer) As List(Of String)
+        Dim lines As New List(Of String)
+        Dim keep As Integer = grid.SLine
+        Dim i As Integer = 0
+        Do
+            grid.SLine = i
+            Try
+                lines.Add(String.Join("|", columns.Select(Function(c) CStr(grid(c)))))
+            Catch ex As IndexOutOfRangeException
+                Exit Do
+            End Try
+            i += 1
+        Loop
+        grid.SLine = keep
+        Return lines
+    End Function
+
     ' Answers the modal window on top: a message box gets the next DialogResult queued (OK or Yes
     ' when none is), a file dialog the next file name.
     Private Sub Ticker_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Ticker.Tick
@@ -84,6 +170,12 @@ Public Module Harness
                 Dim chosen As Button = buttons.Find(Function(b) b.Text.Replace("&", "") = wanted.ToString())
                 If chosen Is Nothing Then chosen = buttons.Find(Function(b) b.Text.Replace("&", "") = "OK" OrElse b.Text.Replace("&", "") = "Yes")
                 chosen.PerformClick()
+            ElseIf kind = "DialogForm" AndAlso Answers.Count > 0 AndAlso TypeOf Answers.Peek() Is String Then
+                Dim name As ComboBox = f.Controls.OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown)
+                name.Text = CStr(Answers.Dequeue())
+                f.Controls.OfType(Of Button)().First(Function(b) b.Text = "Save" OrElse b.Text = "Open").PerformClick()
+            ElseIf (kind = "DebCredForm" OrElse kind = "FrmRecurringAdd" OrElse kind = "FrmAbout") AndAlso Answers.Count > 0 AndAlso TypeOf Answers.Peek() Is Action(Of Form) Then
+                DirectCast(Answers.Dequeue(), Action(Of Form))(f)
             End If
         Next
     End Sub

@@ -266,8 +266,8 @@ Partial Public Class FrmMain
             End If
         Next
         InCallFormData.FieldDte = pickStAR.Value : InCallFormData.FieldTwo = SumTxt.Text
-        ' ComboOne holds the sign: 0 when Pos is checked, 1 when it is not.
-        If NegPos.Checked Then InCallFormData.ComboOne = 0 Else InCallFormData.ComboOne = 1
+        ' ComboOne holds the sign: 1 when Pos is checked, 0 when it is not.
+        If NegPos.Checked Then InCallFormData.ComboOne = 1 Else InCallFormData.ComboOne = 0
         SelBudLine = 0
         '--------------------------------------------------------------------------------
         Call OpenForm(10, False)
@@ -296,7 +296,7 @@ Partial Public Class FrmMain
         ' The budget index is kept so it can be restored after the type form closes. Restoring it
         ' raises BudCmb_SelectedIndexChanged, whose action depends on FormActive at that moment.
         InCallFormData.ComboTwo = BudCmb.SelectedIndex
-        If NegPos.Checked Then InCallFormData.ComboOne = 0 Else InCallFormData.ComboOne = 1
+        If NegPos.Checked Then InCallFormData.ComboOne = 1 Else InCallFormData.ComboOne = 0
         SelTrLine = 0
         '--------------------------------------------------------------------------------
         Call OpenForm(1, False)
