@@ -11,17 +11,21 @@ Public Module Harness
     Private WithEvents Ticker As Timer
     Private Const Flags As BindingFlags = BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic
 
-    Public Function StartMain(ByVal Optional trial As Boolean = True) As FrmMain
-        Dim dir As String = Path.Combine(Path.GetTempPath(), "evtavan-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(dir)
-        File.Copy(Path.Combine(TestContext.CurrentContext.TestDirectory, "Language.txt"), Path.Combine(dir, "Language.txt"))
-        For Each name As String In New String() {"SOFTWARE\EVRAFEN", "SOFTWARE\ZENNEDEX", "ControlPanel", "SOFTWARE\Azr"}
-            Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(name, False)
-        Next
+    ' A new start: on a fresh folder and registry, or again on the folder and registry of the last.
+    Public Function StartMain(ByVal Optional again As Boolean = False, ByVal Optional language As Linguistics.Languages = Linguistics.Languages.English) As FrmMain
+        Dim dir As String = Connection.MyPath
+        If Not again Then
+            dir = Path.Combine(Path.GetTempPath(), "evtavan-" & Guid.NewGuid().ToString("N"))
+            Directory.CreateDirectory(dir)
+            File.Copy(Path.Combine(TestContext.CurrentContext.TestDirectory, "Language.txt"), Path.Combine(dir, "Language.txt"))
+            For Each name As String In New String() {"SOFTWARE\EVRAFEN", "SOFTWARE\ZENNEDEX", "ControlPanel", "SOFTWARE\Azr"}
+                Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(name, False)
+            Next
+        End If
         Messages.Clear()
         Answers.Clear()
         Connection.MyPath = dir
-        Connection.CurrentLang = Linguistics.Languages.English
+        Connection.CurrentLang = language
         Connection.PermitWork = True
         Connection.FillLanguages()
         If Ticker Is Nothing Then
@@ -32,7 +36,7 @@ Public Module Harness
         Dim main As New FrmMain()
         main.Show()
         ' The program's first activation: the trial date is written and recurring entries posted.
-        If trial Then Run(main, "FrmMain_Activated", main, EventArgs.Empty)
+        Run(main, "FrmMain_Activated", main, EventArgs.Empty)
         Return main
     End Function
 
@@ -44,6 +48,11 @@ Public Module Harness
             Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex.InnerException).Throw()
             Return Nothing
         End Try
+    End Function
+
+    Public Function Setting(ByVal name As String) As Object
+        Dim key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\EVRAFEN\EvtaVan")
+        Return If(key Is Nothing, Nothing, key.GetValue(name))
     End Function
 
     Public Function GetField(ByVal target As Object, ByVal name As String) As Object
@@ -121,6 +130,10 @@ Public Module Harness
     ' Picks the account in the register's accounts menu.
     Public Sub SelectAccount(ByVal main As FrmMain, ByVal name As String)
         Run(main, "JfBtn_Click")
+        PickAccount(main, name)
+    End Sub
+
+    Public Sub PickAccount(ByVal main As FrmMain, ByVal name As String)
         For Each item As MenuItem In main.MnAccounts.MenuItems
             If item.Text = name Then
                 item.PerformClick()

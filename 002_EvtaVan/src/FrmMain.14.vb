@@ -24,6 +24,11 @@ Partial Public Class FrmMain
 		Dim check As Boolean
 		Dim topAcc As TreeNode
 		Dim dishExist As Integer
+		' Checks set in code (the load's and this handler's own) raise AfterCheck again here; only
+		' the user's ticks are handled, once, or the flips below would recurse without end.
+		Static busy As Boolean
+		If busy Or e.Action = TreeViewAction.Unknown Then Exit Sub
+		busy = True
 		If IsNothing(e.Node.Parent) Then
 			dishExist = -1
 		Else
@@ -110,6 +115,7 @@ Partial Public Class FrmMain
 				End If
 			End If
 		End If
+		busy = False
 	End Sub
 
 #Region "Budgets"
