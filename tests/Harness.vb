@@ -186,9 +186,10 @@ Public Module Harness
             ElseIf kind = "DialogForm" AndAlso Answers.Count > 0 AndAlso TypeOf Answers.Peek() Is String Then
                 Dim name As ComboBox = f.Controls.OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown)
                 name.Text = CStr(Answers.Dequeue())
-                f.Controls.OfType(Of Button)().First(Function(b) b.Text = "Save" OrElse b.Text = "Open").PerformClick()
+                f.BeginInvoke(New Action(AddressOf f.Controls.OfType(Of Button)().First(Function(b) b.Text = "Save" OrElse b.Text = "Open").PerformClick))
             ElseIf (kind = "DebCredForm" OrElse kind = "FrmRecurringAdd" OrElse kind = "FrmAbout") AndAlso Answers.Count > 0 AndAlso TypeOf Answers.Peek() Is Action(Of Form) Then
-                DirectCast(Answers.Dequeue(), Action(Of Form))(f)
+                ' Run from the form's message loop, so that the windows it opens are answered too.
+                f.BeginInvoke(Answers.Dequeue(), f)
             End If
         Next
     End Sub

@@ -1,10 +1,10 @@
 <TestFixture, Apartment(Threading.ApartmentState.STA)>
 Public Class ReportTests
-    Private StartOfMonth As Date = New Date(Today.Year, Today.Month, 1)
+    Private Shared StartOfMonth As Date = New Date(Today.Year, Today.Month, 1)
 
     ' Bank 100 and Cash 20; last month Salary +1000 and Market -50 on Bank; this month Market -30
     ' on Bank and -10 on Cash.
-    Friend Function Setup() As FrmMain
+    Friend Shared Function Setup() As FrmMain
         Dim main As FrmMain = StartMain()
         AddAccount(main, "Bank", "100.00", True)
         AddAccount(main, "Cash", "20.00", True)

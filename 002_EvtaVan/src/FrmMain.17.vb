@@ -331,6 +331,8 @@ Partial Public Class FrmMain
         About.ShowDialog()
     End Sub
 
+    ' Passed to the native CreateProcess, which needs the fields in declared order.
+    <System.Runtime.InteropServices.StructLayout(System.Runtime.InteropServices.LayoutKind.Sequential)>
     Public Class ProcessInfo
         Public hProcess As IntPtr
         Public hThread As IntPtr
