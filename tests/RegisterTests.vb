@@ -1,6 +1,6 @@
 <TestFixture, Apartment(Threading.ApartmentState.STA)>
 Public Class RegisterTests
-    Private Function Setup() As FrmMain
+    Friend Shared Function Setup() As FrmMain
         Dim main As FrmMain = StartMain()
         AddAccount(main, "Bank", "100.00", True)
         AddAccount(main, "Cash", "20.00", True)

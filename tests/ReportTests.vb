@@ -5,14 +5,7 @@ Public Class ReportTests
     ' Bank 100 and Cash 20; last month Salary +1000 and Market -50 on Bank; this month Market -30
     ' on Bank and -10 on Cash.
     Friend Shared Function Setup() As FrmMain
-        Dim main As FrmMain = StartMain()
-        AddAccount(main, "Bank", "100.00", True)
-        AddAccount(main, "Cash", "20.00", True)
-        AddBudget(main, "Work", 13)
-        AddBudget(main, "Food", 3)
-        AddType(main, "Salary", "Work", "Income")
-        AddType(main, "Market", "Food", "Expense")
-        SelectAccount(main, "Bank")
+        Dim main As FrmMain = RegisterTests.Setup()
         AddEntry(main, StartOfMonth.AddDays(-10), "Work", "Salary", "1000.00", True)
         AddEntry(main, StartOfMonth.AddDays(-5), "Food", "Market", "50.00", True)
         AddEntry(main, StartOfMonth, "Food", "Market", "30.00", True)

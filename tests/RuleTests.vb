@@ -9,14 +9,20 @@ Public Class RuleTests
         End Try
     End Sub
 
-    <Test>
-    Public Sub TheStoredSignFollowsTheTypeAndPosNeg()
+    ' Bank, a budget All with an income Salary and an expense Market, and the register of Bank.
+    Private Shared Function Start() As FrmMain
         Dim main As FrmMain = StartMain()
         AddAccount(main, "Bank", "0.00", True)
         AddBudget(main, "All", 1)
         AddType(main, "Salary", "All", "Income")
         AddType(main, "Market", "All", "Expense")
         SelectAccount(main, "Bank")
+        Return main
+    End Function
+
+    <Test>
+    Public Sub TheStoredSignFollowsTheTypeAndPosNeg()
+        Dim main As FrmMain = Start()
         Run(main, "ReloadJFsumAsc")
         AddEntry(main, Today, "All", "Salary", "1.00", True)
         AddEntry(main, Today, "All", "Salary", "2.00", False)
@@ -60,12 +66,7 @@ Public Class RuleTests
 
     <Test>
     Public Sub DeletingATypeTakesItsEntriesAndTemplates()
-        Dim main As FrmMain = StartMain()
-        AddAccount(main, "Bank", "0.00", True)
-        AddBudget(main, "All", 1)
-        AddType(main, "Salary", "All", "Income")
-        AddType(main, "Market", "All", "Expense")
-        SelectAccount(main, "Bank")
+        Dim main As FrmMain = Start()
         AddEntry(main, Today, "All", "Salary", "1.00", True)
         AddEntry(main, Today, "All", "Market", "2.00", True)
         Execute("INSERT INTO TblRecurrings (RecTransactionTypeID, Periodicity, DebetID, CreditID, Amount) VALUES (2, 31, 1, 0, -2)")
