@@ -31,10 +31,7 @@ Public Class BudgetTests
         SelectAccount(main, "Bank")
         AddEntry(main, Today, "Food", "Market", "10.00", True)
         AddEntry(main, Today, "Home", "Rent", "500.00", True)
-        Connection.CnSQL.Open()
-        Dim cmd As New System.Data.SqlServerCe.SqlCeCommand("INSERT INTO TblRecurrings (RecTransactionTypeID, Periodicity, DebetID, CreditID, Amount) VALUES (1, 31, 1, 0, 10)", Connection.CnSQL)
-        cmd.ExecuteNonQuery()
-        Connection.CnSQL.Close()
+        Execute("INSERT INTO TblRecurrings (RecTransactionTypeID, Periodicity, DebetID, CreditID, Amount) VALUES (1, 31, 1, 0, 10)")
         Run(main, "BudBtn_Click")
         main.BudGrid.SLine = 0
         Answers.Enqueue(DialogResult.Yes)

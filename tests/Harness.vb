@@ -63,6 +63,15 @@ Public Module Harness
         target.GetType().GetField(name, Flags).SetValue(target, value)
     End Sub
 
+    Public Sub Execute(ByVal sql As String)
+        Connection.CnSQL.Open()
+        Try
+            Call New System.Data.SqlServerCe.SqlCeCommand(sql, Connection.CnSQL).ExecuteNonQuery()
+        Finally
+            Connection.CnSQL.Close()
+        End Try
+    End Sub
+
     Public Function Query(ByVal sql As String) As List(Of Object())
         Dim rows As New List(Of Object())
         Connection.CnSQL.Open()

@@ -1,14 +1,5 @@
 <TestFixture, Apartment(Threading.ApartmentState.STA)>
 Public Class RuleTests
-    Private Shared Sub Execute(ByVal sql As String)
-        Connection.CnSQL.Open()
-        Try
-            Call New System.Data.SqlServerCe.SqlCeCommand(sql, Connection.CnSQL).ExecuteNonQuery()
-        Finally
-            Connection.CnSQL.Close()
-        End Try
-    End Sub
-
     ' Bank, a budget All with an income Salary and an expense Market, and the register of Bank.
     Private Shared Function Start() As FrmMain
         Dim main As FrmMain = StartMain()
