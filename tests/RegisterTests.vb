@@ -98,8 +98,17 @@ Public Class RegisterTests
         Assert.That(GetField(main, "FormActive"), [Is].EqualTo("pJF_AddEntry"))
         Assert.That(main.TransCmb.Text, [Is].EqualTo("Bakery"))
         Assert.That(main.SumTxt.Text, [Is].EqualTo("7.00"))
+        Assert.That(main.NegPos.Checked, [Is].False)
+        ' So does a budget saved from it.
+        main.BudCmb.SelectedIndex = 0
+        main.BudTxt.Text = "Home"
+        ChooseIcon(main, 5)
+        Run(main, "BtnBudSave_Click")
+        Assert.That(main.NegPos.Checked, [Is].False)
+        Choose(main.BudCmb, "Food")
+        Choose(main.TransCmb, "Bakery")
         Run(main, "BtnJFSave_Click")
-        Assert.That(Query("SELECT FldSum, TransactionType FROM TblRegister"), [Is].EqualTo(New Object() {New Object() {-7D, 3}}))
+        Assert.That(Query("SELECT FldSum, TransactionType FROM TblRegister"), [Is].EqualTo(New Object() {New Object() {7D, 3}}))
         main.Close()
     End Sub
 End Class

@@ -35,6 +35,37 @@ Public Class RuleTests
     End Sub
 
     <Test>
+    Public Sub EditFormsShowTheStoredSumAndSign()
+        Dim main As FrmMain = Start()
+        Run(main, "ReloadJFsumAsc")
+        AddEntry(main, Today, "All", "Salary", "2.00", False)
+        AddEntry(main, Today, "All", "Market", "12.50", False)
+        AddEntry(main, Today, "All", "Market", "30.00", True)
+        ' Each entry opened with Edit and saved unchanged keeps its sum and sign.
+        Dim shown As New List(Of String)
+        For line As Integer = 1 To 3
+            main.JFGrid.SLine = line
+            Run(main, "OpenEditTransaction")
+            shown.Add(main.SumTxt.Text & " " & main.NegPos.Text)
+            Run(main, "BtnJFSave_Click")
+        Next
+        Assert.That(shown, [Is].EqualTo(New String() {"30.00 Pos", "2.00 Neg", "12.50 Neg"}))
+        Assert.That(Query("SELECT FldSum FROM TblRegister ORDER BY RegID"), [Is].EqualTo(New Object() {New Object() {-2D}, New Object() {12.5D}, New Object() {-30D}}))
+        ' The template's form shows SQL CE's -500.0000 as 500.00 beside an unticked Neg.
+        Execute("INSERT INTO TblRecurrings (RecTransactionTypeID, Periodicity, DebetID, CreditID, Starts, Ends, Amount, ExecutedUpTo) VALUES (2, 31, 1, 0, CONVERT(DATETIME, '12/01/49'), CONVERT(DATETIME, '12/31/49'), CONVERT(MONEY, '-500.00'), CONVERT(DATETIME, '12/01/49'))")
+        Execute("UPDATE TblRegister SET RecurringID = 1 WHERE RegID = 3")
+        main.JFGrid.SLine = 1
+        Answers.Enqueue(New Action(Of Form)(Sub(f)
+                                                Dim r As FrmRecurringAdd = DirectCast(f, FrmRecurringAdd)
+                                                shown.Add(r.SumTxt.Text & " " & r.NegPos.Text & " " & r.NegPos.Checked)
+                                                r.Close()
+                                            End Sub))
+        Run(main, "Edit_Recurring_Template")
+        Assert.That(shown.Last(), [Is].EqualTo("500.00 Neg False"))
+        main.Close()
+    End Sub
+
+    <Test>
     Public Sub DeletingAnAccountTakesItsEntriesTransfersAndTemplates()
         Dim main As FrmMain = TransferTests.Setup()
         AddType(main, "Fee", "Moves", "Expense")

@@ -538,6 +538,7 @@ Partial Public Class FrmMain
                         If InCallFormData.CollingFormID = 4 Or InCallFormData.CollingFormID = 5 Then
                             SumTxt.Text = InCallFormData.FieldTwo
                             pickStAR.Value = InCallFormData.FieldDte
+                            NegPos.Checked = (InCallFormData.ComboOne = 1)
                         End If
                     End If
 

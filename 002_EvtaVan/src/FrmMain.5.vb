@@ -389,26 +389,15 @@ Partial Public Class FrmMain
 
         Dim valueBef, valueAft As String
         Dim resStruct As NumberTxt
-        Dim myNr As Decimal = value
-        ' The integer part must fit in Int32. A larger value throws here, outside the Try.
+        ' The sum is rounded to the two decimals that NumericTextBox shows, whatever its scale
+        ' (money comes back from mf.sdf with four).
+        Dim myNr As Decimal = Math.Round(Math.Abs(value), 2)
+        ' The integer part must fit in Int32. A larger value throws here.
         Dim myNrInt As String = CStr(System.Convert.ToInt32(Decimal.Truncate(myNr)))
-        Try
-            If myNr >= Decimal.Zero Then
-                ' The fractional part is taken from its text by dropping "0." (or "-0." when
-                ' negative). Example: -12.50 gives "-0.50", then "50", so Value is "12.50" and
-                ' BoolValue is True. For a whole number such as 5, the text is "0", the length
-                ' becomes negative, and Right throws, giving "00".
-                valueAft = Microsoft.VisualBasic.Right(CStr(myNr - Decimal.Truncate(myNr)), Len(CStr(myNr - Decimal.Truncate(myNr))) - 2)
-            Else
-                valueAft = Microsoft.VisualBasic.Right(CStr(myNr - Decimal.Truncate(myNr)), Len(CStr(myNr - Decimal.Truncate(myNr))) - 3)
-            End If
-        Catch ex As Exception
-            valueAft = "00"
-        End Try
-        If InStr(myNrInt, "-", CompareMethod.Text) > 0 Then
-            resStruct.BoolValue = True
-            myNrInt = Replace(myNrInt, "-", "")
-        End If
+        ' The fraction is always two digits, and the sign goes to BoolValue alone. Example:
+        ' -12.5 gives Value "12.50" and BoolValue True; -30 gives "30.00"; -0.5 gives "0.50", True.
+        valueAft = Format((myNr - Decimal.Truncate(myNr)) * 100, "00")
+        resStruct.BoolValue = value < Decimal.Zero
         resStruct.Value = myNrInt & "." & valueAft
 
         Return resStruct

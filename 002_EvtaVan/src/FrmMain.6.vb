@@ -21,7 +21,7 @@ Partial Public Class FrmMain
         Dim LI As EVRAFEN.Utilities.ListItem
         SelLine = JFGrid.LineDataIndex
         Dim DSTo As Date
-        Dim sumSelect, TransferID, TransferDestID As Integer
+        Dim sumSelect, TransferID, TransferDestID, TransType As Integer
         Try
             Connection.CnSQL.Open()
             SQLstr = "SELECT a.TransType, b.TransferID FROM TblTransactionTypes a INNER JOIN TblRegister b ON a.TransID = b.TransactionType WHERE b.RegID = ?"
@@ -31,6 +31,7 @@ Partial Public Class FrmMain
             cmd.Prepare()
             edr = cmd.ExecuteReader()
             While edr.Read
+                TransType = edr("TransType")
                 ' The code treats TransType 3 as a transfer. Only then is TransferID read and
                 ' the linked-pair path taken below.
                 If edr("TransType") = 3 Then
@@ -154,8 +155,11 @@ Partial Public Class FrmMain
             Cursor.Current = Cursors.Default
         Else
             OpenForm(5, False)
-            SumTxt.Text = NumberToNumbTxtBox(CDec(JFGrid.SelectedItemValue(3))).Value
-            NegPos.Checked = True
+            Dim EditSum As NumberTxt = NumberToNumbTxtBox(CDec(JFGrid.SelectedItemValue(3)))
+            SumTxt.Text = EditSum.Value
+            ' Pos is set as JF_EditRecord reads it back: for TransType 1 it keeps the sum's sign,
+            ' for the other types it makes the sum negative.
+            NegPos.Checked = (EditSum.BoolValue <> (TransType = 1))
             SumTxt.DecimalPart = False
 
 

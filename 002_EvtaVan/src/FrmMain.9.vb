@@ -143,7 +143,7 @@ Partial Public Class FrmMain
     ''' <summary>
     ''' The caption shows the sign that will be applied. Checked means positive.
     ''' </summary>
-    Private Sub NegPos_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles NegPos.CheckStateChanged
+    Private Sub NegPos_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles NegPos.CheckedChanged
         If NegPos.Checked Then
             NegPos.Text = "Pos"
         Else

@@ -186,7 +186,7 @@ Public Class FrmRecurringAdd
     End Sub
 #End Region
 #Region " NegPos_CheckStateChanged "
-    Private Sub NegPos_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles NegPos.CheckStateChanged
+    Private Sub NegPos_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles NegPos.CheckedChanged
         If Me.NegPos.Checked Then
             Me.NegPos.Text = "Pos"
         Else

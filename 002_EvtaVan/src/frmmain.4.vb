@@ -182,6 +182,7 @@ Partial Public Class FrmMain
                 SumTxt.Text = InCallFormData.FieldTwo
                 Dim pickedDte As DateTime = InCallFormData.FieldDte
                 pickStAR.Value = pickedDte
+                NegPos.Checked = (InCallFormData.ComboOne = 1)
             Else
                 OpenForm(0, True)
             End If
