@@ -170,4 +170,29 @@ Public Class RuleTests
         Assert.That(Query("SELECT ExecutedUpTo FROM TblRecurrings ORDER BY RecID"), [Is].EqualTo(New Object() {New Object() {Today.AddDays(-4)}, New Object() {weekStart.AddDays(14)}, New Object() {Today}}))
         main.Close()
     End Sub
+
+    <Test>
+    Public Sub NoStepAfterTodayOrAfterTheEndIsPosted()
+        Dim main As FrmMain = StartMain()
+        AddAccount(main, "Bank", "0.00", True)
+        AddBudget(main, "All", 1)
+        AddType(main, "Fee", "All", "Expense")
+        Dim f As String = "MM/dd/yy"
+        Dim inv As Globalization.CultureInfo = Globalization.CultureInfo.InvariantCulture
+        Dim tomorrow As Date = Today.AddDays(1)
+        Dim ends As Date = Today.AddDays(-1)
+        ' Started a few periods back on a day after today's: monthly, weekly, and yearly ended yesterday.
+        For Each t As Object() In New Object() {New Object() {31, tomorrow.AddMonths(-3), Today.AddYears(1)}, New Object() {21, tomorrow.AddDays(-21), Today.AddYears(1)}, New Object() {41, tomorrow.AddYears(-2), ends}}
+            Execute("INSERT INTO TblRecurrings (RecTransactionTypeID, Periodicity, DebetID, CreditID, Starts, Ends, Amount, ExecutedUpTo) VALUES (1, " & t(0) & ", 1, 0, CONVERT(DATETIME, '" & CDate(t(1)).ToString(f, inv) & "'), CONVERT(DATETIME, '" & CDate(t(2)).ToString(f, inv) & "'), CONVERT(MONEY, '-1.00'), CONVERT(DATETIME, '" & CDate(t(1)).ToString(f, inv) & "'))")
+        Next
+        Run(main, "Execute_Recurring")
+        Dim rows As List(Of Object()) = Query("SELECT RecurringID, Dte FROM TblRegister")
+        Dim last() As Date = Enumerable.Range(1, 3).Select(Function(id) rows.Where(Function(r) CInt(r(0)) = id).Max(Function(r) CDate(r(1)))).ToArray()
+        Assert.That(Query("SELECT ExecutedUpTo FROM TblRecurrings ORDER BY RecID").Select(Function(r) CDate(r(0))), [Is].EqualTo(last))
+        ' Each last step is the final one on or before today, or on or before the end.
+        Assert.That(last(0) <= Today AndAlso last(0).AddMonths(1) > Today, "monthly: " & last(0))
+        Assert.That(last(1) <= Today AndAlso last(1).AddDays(7) > Today, "weekly: " & last(1))
+        Assert.That(last(2) <= ends AndAlso last(2).AddYears(1) > ends, "yearly: " & last(2))
+        main.Close()
+    End Sub
 End Class

@@ -106,7 +106,8 @@ Partial Public Class FrmMain
                     Times = DateDiff(DateInterval.Day, regLastD, toDate)
                 Case "Weeks"
                     ' WeekOfYear counts calendar week boundaries crossed, not whole 7-day spans,
-                    ' so it can differ by one from the 7-day steps taken below.
+                    ' so, as with months and years, the last step below can fall one period after
+                    ' toDate; it is dropped there.
                     Times = DateDiff(DateInterval.WeekOfYear, regLastD, toDate)
                 Case "Months"
                     Times = DateDiff(DateInterval.Month, regLastD, toDate)
@@ -148,6 +149,8 @@ Partial Public Class FrmMain
                 dates(X) = tmpdate
 
             Next
+            ' A last step after toDate is left for the first start on or after its date.
+            If Times > 0 AndAlso dates(Times) > toDate Then Times = Times - 1
 
             'проверяем наличие записи и добавляем регулярку
             For X = 0 To Times
