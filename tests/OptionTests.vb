@@ -5,6 +5,10 @@ Public Class OptionTests
         Dim main As FrmMain = StartMain()
         Run(main, "AccountsStp_Click")
         Run(main, "DisplayMonth_Click")
+        ' The register keeps the period's caption when it is opened again.
+        Run(main, "AccBtn_Click")
+        Run(main, "JfBtn_Click")
+        Assert.That(main.FormLabel.Text, [Is].EqualTo("Register - this month"))
         Run(main, "ItmHideTotalSdo_Click")
         Run(main, "MenuItemFra_Click")
         Assert.That(Messages.Last(), [Is].EqualTo("The language will change at the next start."))
@@ -52,6 +56,11 @@ Public Class OptionTests
         Assert.That(Query("SELECT AccDescr FROM TblAccounts"), [Is].EqualTo(New Object() {New Object() {"Bank"}}))
         Assert.That(main.MnAccounts.MenuItems.Count, [Is].EqualTo(0))
         Run(main, "AccBtn_Click")
+        Assert.That(GridLines(main.AccGrid, 0), [Is].EqualTo(New String() {"Bank"}))
+        ' A restore with the accounts open reloads their list.
+        AddAccount(main, "Cash", "5.00", True)
+        Answers.Enqueue(backup)
+        Run(main, "MnRestore_Click")
         Assert.That(GridLines(main.AccGrid, 0), [Is].EqualTo(New String() {"Bank"}))
         main.Close()
     End Sub

@@ -329,6 +329,7 @@ Partial Public Class FrmMain
     Private Sub MnAbout_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MnAbout.Click
         Dim About As New FrmAbout()
         About.ShowDialog()
+        About.Dispose()
     End Sub
 
     ' Passed to the native CreateProcess, which needs the fields in declared order.

@@ -328,10 +328,11 @@ Partial Public Class FrmMain
         WriteDisplayPeriod(1)
         DetermineDisplayPeriod()
         ' Only the Journal_Fact view is reloaded and relabelled here. Other views keep their
-        ' current contents.
+        ' current contents; the register's caption is kept for its next opening.
+        Manage(3).FormLabelText = GetControlText("FrmMain", "FormLabelJFall", CurrentLang)
         If FormActive = "Journal_Fact" Then
             Journal_Fact_Load(AccountSelected, SortJFstr)
-            FormLabel.Text = GetControlText("FrmMain", "FormLabelJFall", CurrentLang)
+            FormLabel.Text = Manage(3).FormLabelText
         End If
         Cursor.Current = System.Windows.Forms.Cursors.Default
     End Sub
@@ -344,9 +345,10 @@ Partial Public Class FrmMain
         DetermineDisplayPeriod()
         ' The label is set after the reload, so it changes only once loading returns without an
         ' error.
+        Manage(3).FormLabelText = GetControlText("FrmMain", "FormLabelJFyear", CurrentLang)
         If FormActive = "Journal_Fact" Then
             Journal_Fact_Load(AccountSelected, SortJFstr)
-            FormLabel.Text = GetControlText("FrmMain", "FormLabelJFyear", CurrentLang)
+            FormLabel.Text = Manage(3).FormLabelText
         End If
         Cursor.Current = System.Windows.Forms.Cursors.Default
     End Sub

@@ -17,10 +17,11 @@ Partial Public Class FrmMain
         DetermineDisplayPeriod()
 
         ' Only the journal view is reloaded here. Other views keep their current contents until
-        ' they are loaded again.
+        ' they are loaded again; the register's caption is kept for its next opening.
+        Manage(3).FormLabelText = GetControlText("FrmMain", "FormLabelJFmonth", CurrentLang)
         If FormActive = "Journal_Fact" Then
             Journal_Fact_Load(AccountSelected, SortJFstr)
-            FormLabel.Text = GetControlText("FrmMain", "FormLabelJFmonth", CurrentLang)
+            FormLabel.Text = Manage(3).FormLabelText
         End If
 
         Cursor.Current = Cursors.Default
@@ -65,6 +66,14 @@ Partial Public Class FrmMain
         ' Only the active view is reloaded now. Budgets are always filled before transaction types
         ' because the BudTrans relation requires each BudgetID to match a loaded BudID.
         Select Case FormActive
+
+            Case "Accounts"
+
+                Accounts_Load()
+
+            Case "Budgets"
+
+                Budgets_Load()
 
             Case "Transaction_Types"
 
@@ -145,6 +154,7 @@ Partial Public Class FrmMain
 
                     Dim aboutForm As FrmAbout = New FrmAbout()
                     aboutForm.ShowDialog()
+                    aboutForm.Dispose()
 
                 Else
 
@@ -164,6 +174,7 @@ Partial Public Class FrmMain
                 MessageBox.Show(GetControlText("FrmMain", "MSGregInfoStrExp", CurrentLang), "Money Expert", MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1)
                 Dim aboutForm As FrmAbout = New FrmAbout()
                 aboutForm.ShowDialog()
+                aboutForm.Dispose()
 
         End Select
 

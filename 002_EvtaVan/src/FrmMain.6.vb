@@ -146,6 +146,7 @@ Partial Public Class FrmMain
                 cmd.Dispose()
                 Connection.CnSQL.Close()
             End Try
+            dc.Dispose()
 
             ' Ds is rebuilt before the journal reloads. The context menu and the non-transfer
             ' edit path both query Ds, so they then see the new sums and dates.
@@ -475,6 +476,7 @@ Partial Public Class FrmMain
             ' With no period selected, SelectedItem is Nothing and reading ID throws. The
             ' message is shown and no template is inserted.
             RecPeriod = (CType(fPeriods.CmbPeriods.SelectedItem, EVRAFEN.Utilities.ListItem)).ID
+            fPeriods.Dispose()
             ' ExecutedUpTo is seeded with the start date. Starts and Ends go in as MM/dd/yy
             ' text.
             sqlstr = "INSERT INTO TblRecurrings (RecTransactionTypeID, Periodicity, DebetID, CreditID, " & _

@@ -429,6 +429,7 @@ Partial Public Class FrmMain
             Else
                 tmpmoney = "-" & recForm.SumTxt.Text
             End If
+            recForm.Dispose()
             Dim Units As String
             Dim UntisYy As Integer
             Units = SqlPeriodicitySplit(periodicityID.ToString).Units

@@ -359,6 +359,7 @@ Partial Public Class FrmMain
             End If
         Next
         dbc_form.ShowDialog()
+        dbc_form.Dispose()
     End Sub
 
     Private Sub Populate_TransCmb()
