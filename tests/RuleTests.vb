@@ -173,17 +173,14 @@ Public Class RuleTests
 
     <Test>
     Public Sub NoStepAfterTodayOrAfterTheEndIsPosted()
-        Dim main As FrmMain = StartMain()
-        AddAccount(main, "Bank", "0.00", True)
-        AddBudget(main, "All", 1)
-        AddType(main, "Fee", "All", "Expense")
+        Dim main As FrmMain = Start()
         Dim f As String = "MM/dd/yy"
         Dim inv As Globalization.CultureInfo = Globalization.CultureInfo.InvariantCulture
         Dim tomorrow As Date = Today.AddDays(1)
         Dim ends As Date = Today.AddDays(-1)
         ' Started a few periods back on a day after today's: monthly, weekly, and yearly ended yesterday.
         For Each t As Object() In New Object() {New Object() {31, tomorrow.AddMonths(-3), Today.AddYears(1)}, New Object() {21, tomorrow.AddDays(-21), Today.AddYears(1)}, New Object() {41, tomorrow.AddYears(-2), ends}}
-            Execute("INSERT INTO TblRecurrings (RecTransactionTypeID, Periodicity, DebetID, CreditID, Starts, Ends, Amount, ExecutedUpTo) VALUES (1, " & t(0) & ", 1, 0, CONVERT(DATETIME, '" & CDate(t(1)).ToString(f, inv) & "'), CONVERT(DATETIME, '" & CDate(t(2)).ToString(f, inv) & "'), CONVERT(MONEY, '-1.00'), CONVERT(DATETIME, '" & CDate(t(1)).ToString(f, inv) & "'))")
+            Execute("INSERT INTO TblRecurrings (RecTransactionTypeID, Periodicity, DebetID, CreditID, Starts, Ends, Amount, ExecutedUpTo) VALUES (2, " & t(0) & ", 1, 0, CONVERT(DATETIME, '" & CDate(t(1)).ToString(f, inv) & "'), CONVERT(DATETIME, '" & CDate(t(2)).ToString(f, inv) & "'), CONVERT(MONEY, '-1.00'), CONVERT(DATETIME, '" & CDate(t(1)).ToString(f, inv) & "'))")
         Next
         Run(main, "Execute_Recurring")
         Dim rows As List(Of Object()) = Query("SELECT RecurringID, Dte FROM TblRegister")
