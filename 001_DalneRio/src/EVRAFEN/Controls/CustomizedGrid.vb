@@ -178,7 +178,7 @@ Namespace EVRAFEN.Controls
             Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
                 Dim LineBrush As New SolidBrush(Me.MainColor)
                 Dim AltLineBrush As New SolidBrush(Me.AltColor)
-                Dim CurBrush As SolidBrush
+                Dim CurBrush As SolidBrush = AltLineBrush
                 Dim AscLine As Integer
                 Dim PaintedLin As Integer
                 Dim SelectionPen As New Pen(Color.Gray)
@@ -197,6 +197,8 @@ Namespace EVRAFEN.Controls
                 Dim HdrPen As New Pen(Me.HeadersBorderColor)
                 Dim SelBr As New SolidBrush(Me.SelColor)
                 Dim SelTextBr As New SolidBrush(Me.SelTextColor)
+                Dim HdrFont As New Font("Tahoma", 8.25, FontStyle.Bold)
+                Dim CellFont As New Font("Tahoma", 8.25, FontStyle.Regular)
 
                 Dim ErBrush As New SolidBrush(Color.Silver)
                 Dim gr As Graphics = e.Graphics
@@ -240,7 +242,7 @@ Namespace EVRAFEN.Controls
                         Dim Tr As Rectangle = rTes
                         gr.FillRectangle(HdrBrush, Tr)
                         gr.DrawRectangle(HdrPen, Tr)
-                        gr.DrawString(Me.Column(i).HeaderText, New Font("Tahoma", 8.25, FontStyle.Bold), HdrTextBrush, CSng(AscLine) + 3.0!, CSng(Tr.Top) + 2.0!)
+                        gr.DrawString(Me.Column(i).HeaderText, HdrFont, HdrTextBrush, CSng(AscLine) + 3.0!, CSng(Tr.Top) + 2.0!)
                     Next
                     CurPos = 0
                 End If
@@ -249,12 +251,13 @@ Namespace EVRAFEN.Controls
                 ' the item array.
                 Dim LastDrItem As Integer = Me.FirstItemToDisplay * (UBound(Me.Column) + 1)
                 Dim FirsDrItem As Integer = (Me.LastItemToDisplay - 1) * (UBound(Me.Column) + 1)
+                Me.CurBrushInd = (Me.FirstItemToDisplay + 1) Mod 2
 
                 For j = LastDrItem To FirsDrItem
                     If j > UBound(Me.Item) Then Exit For
                     ' Colour alternation flips each time the line index changes between
-                    ' consecutive items. CurBrushInd is a field, so after scrolling the starting
-                    ' colour carries over from the previous paint.
+                    ' consecutive items, starting from the parity of the first displayed line, so
+                    ' even lines take AltColor and odd lines MainColor however the view is scrolled.
                     If j = 0 Then
                         CurBrush = AltLineBrush
                         Me.CurBrushInd = 0
@@ -309,9 +312,9 @@ Namespace EVRAFEN.Controls
                     End If
                     If Me.Item(j).IconValue = False Then
                         If Me.Item(j).LineIndex = Me.SelectedLine Then
-                            gr.DrawString(Me.Item(j).CellText, New Font("Tahoma", 8.25, FontStyle.Regular), SelTextBr, CSng(AscLine) + 3.0!, CSng(r1.Top) + 2.0!)
+                            gr.DrawString(Me.Item(j).CellText, CellFont, SelTextBr, CSng(AscLine) + 3.0!, CSng(r1.Top) + 2.0!)
                         Else
-                            gr.DrawString(Me.Item(j).CellText, New Font("Tahoma", 8.25, FontStyle.Regular), TextBr, CSng(AscLine) + 3.0!, CSng(r1.Top) + 2.0!)
+                            gr.DrawString(Me.Item(j).CellText, CellFont, TextBr, CSng(AscLine) + 3.0!, CSng(r1.Top) + 2.0!)
                         End If
                     Else
                         ' CellText of an icon cell is parsed with CInt as an index into Icons.
@@ -345,7 +348,7 @@ Namespace EVRAFEN.Controls
                         End If
                         Dim rTes As New Rectangle(StartPos, 17, Itemwith, 0)
                         Dim Tr As Rectangle = rTes
-                        gr.DrawRectangle(New Pen(Me.HeadersBorderColor), Tr)
+                        gr.DrawRectangle(HdrPen, Tr)
                     Next
                 End If
                 ' These events fire on every paint, so the parent resizes its scroll bars each
@@ -360,7 +363,10 @@ Namespace EVRAFEN.Controls
                 HdrBrush.Dispose()
                 HdrTextBrush.Dispose()
                 HdrPen.Dispose()
-                gr.Dispose()
+                SelBr.Dispose()
+                SelTextBr.Dispose()
+                HdrFont.Dispose()
+                CellFont.Dispose()
             End Sub
 
 
@@ -404,7 +410,9 @@ Namespace EVRAFEN.Controls
                                 Dim br As New SolidBrush(Color.Black)
                                 ' The guide line is drawn straight onto the screen and is not
                                 ' kept. The next paint of that area removes it.
-                                Me.CreateGraphics.FillRectangle(br, TtpPoint.X, 0, 2, Me.Height)
+                                Dim Guide As Graphics = Me.CreateGraphics
+                                Guide.FillRectangle(br, TtpPoint.X, 0, 2, Me.Height)
+                                Guide.Dispose()
                                 br.Dispose()
                                 Me.DragLine = TtpPoint.X
                                 Me.DragColumn = True
@@ -478,6 +486,7 @@ Namespace EVRAFEN.Controls
                 Dim Itemwith As Integer
                 Dim SelBr As New SolidBrush(Me.SelColor)
                 Dim SelTextBr As New SolidBrush(Me.SelTextColor)
+                Dim CellFont As New Font("Tahoma", 8.25, FontStyle.Regular)
 
                 Dim j As Integer
                 Dim YCor As Integer
@@ -516,13 +525,14 @@ Namespace EVRAFEN.Controls
                     Dim r1 As Rectangle = r
                     Gr.FillRectangle(SelBr, r1)
                     If Me.Item(j).IconValue = False Then
-                        Gr.DrawString(Me.Item(j).CellText, New Font("Tahoma", 8.25, FontStyle.Regular), SelTextBr, CSng(AscLine) + 3.0!, CSng(r1.Top) + 2.0!)
+                        Gr.DrawString(Me.Item(j).CellText, CellFont, SelTextBr, CSng(AscLine) + 3.0!, CSng(r1.Top) + 2.0!)
                     Else
                         Gr.DrawImage(Me.Icons(CInt(Me.Item(j).CellText)).Icn, New Rectangle(AscLine + 3, r1.Y, Me.MyBitMap.Width, Me.MyBitMap.Height), 0, 0, Me.MyBitMap.Width, Me.MyBitMap.Height, GraphicsUnit.Pixel, Me.Icons(CInt(Me.Item(j).CellText)).imAttr)
                     End If
                 Next
                 SelBr.Dispose()
                 SelTextBr.Dispose()
+                CellFont.Dispose()
                 Gr.Dispose()
             End Sub
             Private Function SelClear(ByVal SelLine As Integer)
@@ -670,11 +680,11 @@ Namespace EVRAFEN.Controls
                 Me.MyHScr = New System.Windows.Forms.HScrollBar
             End Sub
             Private Sub MyVScr_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles MyVScr.ValueChanged
-                ' The view range is counted in lines. With Top 0, scroll value 45 and line height
-                ' 15, the first line is 3. CInt rounds the quotient to the nearest integer, with
-                ' halves going to the even number.
-                Me.MyNewGrid.FirstItemToDisplay = CInt((Me.Top + Me.MyVScr.Value) / Me.LineHgt)
-                Me.MyNewGrid.LastItemToDisplay = CInt((Me.Height + Me.Top + Me.MyVScr.Value) / Me.LineHgt)
+                ' The view range is counted in lines. With scroll value 45 and line height 15, the
+                ' first line is 3. CInt rounds the quotient to the nearest integer, with halves
+                ' going to the even number.
+                Me.MyNewGrid.FirstItemToDisplay = CInt(Me.MyVScr.Value / Me.LineHgt)
+                Me.MyNewGrid.LastItemToDisplay = CInt((Me.Height + Me.MyVScr.Value) / Me.LineHgt)
                 Me.MyNewGrid.Invalidate()
 
             End Sub
@@ -702,7 +712,7 @@ Namespace EVRAFEN.Controls
                 ' and bottom for the scroll bars.
                 Me.MyNewGrid.Bounds = New Rectangle(1, 1, Me.Width - 16, Me.Height - 16)
                 Me.MyNewGrid.Parent = Me
-                Me.MyNewGrid.LastItemToDisplay = CInt(Me.Height / Me.LineHgt)
+                Me.MyNewGrid.LastItemToDisplay = CInt((Me.Height + Me.MyVScr.Value) / Me.LineHgt)
                 Me.MyNewGrid.PrevoiusWith = Me.MyNewGrid.Width
                 Me.MyVScr.Bounds = New Rectangle(Me.Width - 15, 0, 15, Me.Height)
                 Me.MyVScr.Minimum = 0

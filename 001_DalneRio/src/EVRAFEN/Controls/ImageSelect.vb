@@ -16,7 +16,7 @@ Public Class ImageSelect
 	Inherits System.Windows.Forms.Control
 
 	'constants
-	Private Shared ItemsCollection() As ImageItem             'array containing the items
+	Private Shared ItemsCollection(0) As ImageItem            'array containing the items
 	''' <summary>
 	''' Counts the items added; Add grows the array to index i, which leaves one spare slot past the
 	''' last item.
@@ -69,8 +69,10 @@ Public Class ImageSelect
             Me.Size = New System.Drawing.Size(41, 21)
 
             'Find the selected item
-            For i = 0 To UBound(ItemsCollection, 1)
-                ' SelectedIndex holds an item ID, not an array position, so the match is by ID.
+            iImage = Nothing
+            For i = 0 To UBound(ItemsCollection, 1) - 1
+                ' SelectedIndex holds an item ID, not an array position, so the match is by ID. The
+                ' spare slot is skipped, as in the opened grid; with no match no image is drawn.
                 If ItemsCollection(i).ID = Items.SelectedIndex Then
                     iImage = ItemsCollection(i).ImagePath
                 End If
@@ -81,17 +83,22 @@ Public Class ImageSelect
             gr.FillRectangle(brush, 0, 0, 40, 20) 	'the background
             gr.DrawRectangle(pen, 0, 0, 20, 20)		'1st border
             gr.DrawRectangle(pen, 20, 0, 20, 20)  	'2nd border
-            gr.DrawString("...", New Font("Microsoft Sans Serif", 7, FontStyle.Bold), brushText, 22, 2) 'text
+            Using fnt As New Font("Microsoft Sans Serif", 7, FontStyle.Bold)
+                gr.DrawString("...", fnt, brushText, 22, 2) 'text
+            End Using
 
-            'get image
-            imAttr = New ImageAttributes
-            ' The colour of the top-left pixel is keyed out, so that colour becomes transparent
-            ' everywhere in the icon.
-            imAttr.SetColorKey(iImage.GetPixel(0, 0), iImage.GetPixel(0, 0)) 'get transparent color
+            If iImage IsNot Nothing Then
+                'get image
+                imAttr = New ImageAttributes
+                ' The colour of the top-left pixel is keyed out, so that colour becomes transparent
+                ' everywhere in the icon.
+                imAttr.SetColorKey(iImage.GetPixel(0, 0), iImage.GetPixel(0, 0)) 'get transparent color
 
-            'finally, draw the image to the screen
-            Dim destrect1 As New Rectangle(2, 2, 16, 16) 'set new location for image
-            gr.DrawImage(iImage, destRect1, 0, 0, 16, 16, GraphicsUnit.Pixel, imAttr)
+                'finally, draw the image to the screen
+                Dim destrect1 As New Rectangle(2, 2, 16, 16) 'set new location for image
+                gr.DrawImage(iImage, destRect1, 0, 0, 16, 16, GraphicsUnit.Pixel, imAttr)
+                imAttr.Dispose()
+            End If
 
             '--------------------------- the Item is Opened
         Else
@@ -132,6 +139,7 @@ Public Class ImageSelect
 
                 destRect = New System.Drawing.Rectangle(x, y, 15, 15)
                 gr.DrawImage(iImage, destRect, 0, 0, 15, 15, GraphicsUnit.Pixel, imAttr)
+                imAttr.Dispose()
 
                 ' break back to left column when past the last column
                 x = x + 21
@@ -146,7 +154,6 @@ Public Class ImageSelect
         End If
 
 		'----------------- cleaning up
-		gr.Dispose()
 		pen.Dispose()
 		brush.Dispose()
 		brushText.Dispose()
@@ -187,6 +194,7 @@ Public Class ImageSelect
                     'If you click on the item IMAGE, highlight it and draw it on.
                     gr.DrawImage(iImage, _
                      New Rectangle(x, y, 15, 15), 0, 0, 15, 15, GraphicsUnit.Pixel, imAttr)
+                    imAttr.Dispose()
 
                     '2. Selected Item in the text area
                     'So we get from the collection with its index, the value added into our text-field                                 
@@ -252,11 +260,10 @@ Public Class ImageSelect
         '---------- cleaning up
         Public Shared Sub Clear()
             Try
-                ' Resetting the count makes the next Add start again at slot 0.
+                ' Resetting the count makes the next Add start again at slot 0, and the array keeps
+                ' only the spare slot, so nothing cleared is painted.
                 i = 0
-                ' Before any Add the array is Nothing; the empty Catch turns that case into a
-                ' no-op.
-                Array.Clear(ItemsCollection, ItemsCollection.GetLowerBound(0), ItemsCollection.Length)
+                ReDim ItemsCollection(0)
             Catch ex As Exception
 
             End Try

@@ -17,8 +17,10 @@ Namespace EVRAFEN.Controls
         End Sub
 
         Protected Overrides Sub OnKeyPress(ByVal e As System.Windows.Forms.KeyPressEventArgs)
-            ' Default insertion is suppressed; every change is written through Text below.
+            ' Default insertion is suppressed; every change is written through Text below. A key
+            ' that changes nothing, such as a point or comma, writes the current text back.
             e.Handled = True
+            TrueValue = Me.Text
 
             If IsNumeric(e.KeyChar) Then
                 If DecPart = False Then
@@ -60,8 +62,8 @@ Namespace EVRAFEN.Controls
             End If
 
             Text = TrueValue
-            ' The snapshot is taken only after Text is set, so TextChanged during that assignment
-            ' still sees the previous value.
+            ' The snapshot is taken only after Text is set, so a restore in TextChanged during that
+            ' assignment still sees the previous value.
             AncText = Text
         End Sub
 
@@ -89,6 +91,9 @@ Namespace EVRAFEN.Controls
         Private Sub NumericTextBox_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.TextChanged
             If DelKey = True Then
                 Text = AncText
+            Else
+                ' Text set in code is what these keys then restore, not an older snapshot.
+                AncText = Text
             End If
         End Sub
 
