@@ -102,6 +102,41 @@ Public Class ReportTests
         main.Close()
     End Sub
 
+    <Test>
+    Public Sub TheAccountReviewReadsItsDatesOnAnyCalendarAndAfterAnError()
+        Dim main As FrmMain = Setup()
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("th-TH")
+        Try
+            Run(main, "Acc1Btn_Click")
+            Assert.That(Tree(main)(0), [Is].EqualTo("Account Bank : -30.0000 (1020.0000 total)"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        ' A budget whose icon can't be shown stops the load; the next load counts each entry once.
+        Execute("UPDATE TblBudgets SET IconID = 99 WHERE BudDescr = 'Work'")
+        For Each fill As String In New String() {"TransTypes_Clear", "Budgets_Clear", "Fill_Budgets", "Fill_TransTypes"}
+            Run(main, fill)
+        Next
+        Run(main, "BtnAccRefresh_Click")
+        Assert.That(Messages, [Is].Not.Empty)
+        Execute("UPDATE TblBudgets SET IconID = 13 WHERE BudDescr = 'Work'")
+        For Each fill As String In New String() {"TransTypes_Clear", "Budgets_Clear", "Fill_Budgets", "Fill_TransTypes"}
+            Run(main, fill)
+        Next
+        Run(main, "BtnAccRefresh_Click")
+        Assert.That(Tree(main)(0), [Is].EqualTo("Account Bank : -30.0000 (1020.0000 total)"))
+        main.Close()
+    End Sub
+
+    <Test>
+    Public Sub TheBudgetsReportOpensWithoutBudgets()
+        Dim main As FrmMain = StartMain()
+        Run(main, "CatRevAcc_Click")
+        Assert.That(Tree(main).Take(3), [Is].EqualTo(New String() {"All budgets: 0 (0 total)", "  Not in budgets", "    Opening balances of the accounts: 0"}))
+        main.Close()
+    End Sub
+
     ' A tick as the user's mouse gives it.
     Private Shared Sub Tick(ByVal node As TreeNode, ByVal value As Boolean)
         GetType(TreeNode).GetField("check_reason", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(node, TreeViewAction.ByMouse)

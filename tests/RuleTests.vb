@@ -103,6 +103,46 @@ Public Class RuleTests
     End Sub
 
     <Test>
+    Public Sub ATypeOfAnUnknownKindOpensForEditing()
+        Dim main As FrmMain = Start()
+        Execute("UPDATE TblTransactionTypes SET TransType = 5 WHERE TransDescr = 'Market'")
+        Run(main, "TrBtn_Click")
+        main.MyGrid.SLine = 0
+        Run(main, "OpenEditTransactionType")
+        Assert.That(main.MyTxt1.Text, [Is].EqualTo("Market"))
+        Assert.That(main.BudCmb.Text, [Is].EqualTo("All"))
+        Assert.That(main.TypeCmb.SelectedIndex, [Is].EqualTo(-1))
+        main.Close()
+    End Sub
+
+    <Test>
+    Public Sub DatabaseErrorsAreShownAndLeaveTheDataWhole()
+        Dim main As FrmMain = TransferTests.Setup()
+        ' The second half of a transfer can't be written: neither half is kept.
+        Execute("CREATE TRIGGER Refuse BEFORE INSERT ON TblRegister WHEN NEW.TransferID <> 0 BEGIN SELECT RAISE(ABORT, 'refused'); END")
+        TransferTests.AddTransfer(main, Today, "30.00", "Cash")
+        Assert.That(Messages.Any(Function(m) m.Contains("refused")))
+        Assert.That(Query("SELECT COUNT(*) FROM TblRegister")(0)(0), [Is].EqualTo(0))
+        ' A transfer of the account being deleted can't be removed.
+        Execute("DROP TRIGGER Refuse")
+        TransferTests.AddTransfer(main, Today, "30.00", "Cash")
+        Execute("CREATE TRIGGER Keep BEFORE DELETE ON TblRegister BEGIN SELECT RAISE(ABORT, 'kept'); END")
+        Messages.Clear()
+        Run(main, "AccBtn_Click")
+        main.AccGrid.SLine = 0
+        Answers.Enqueue(DialogResult.Yes)
+        Run(main, "DeleteAccount")
+        Assert.That(Messages.Any(Function(m) m.Contains("kept")))
+        Assert.That(Query("SELECT COUNT(*) FROM TblAccounts")(0)(0), [Is].EqualTo(2))
+        ' The templates can't be read.
+        Execute("DROP TABLE TblRecurrings")
+        Messages.Clear()
+        Run(main, "Execute_Recurring")
+        Assert.That(Messages.Any(Function(m) m.Contains("TblRecurrings")))
+        main.Close()
+    End Sub
+
+    <Test>
     Public Sub DeletingARecurringEntryWithItsSeriesTakesTheTemplate()
         Dim main As FrmMain = StartMain()
         AddAccount(main, "Bank", "0.00", True)

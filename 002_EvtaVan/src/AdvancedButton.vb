@@ -41,17 +41,21 @@ Public Class AdvancedButton
         Dim g As Graphics = CreateGraphics()
         If _On = False Then
             If IsGraphic = False Then
-                g.FillRectangle(New SolidBrush(Color.Red), 0, 0, Width, Height)
-                ' Width - 1 and Height - 1 keep the right and bottom edges of the border
-                ' inside the control.
-                g.DrawRectangle(New Pen(Color.Black), 0, 0, Width - 1, Height - 1)
+                Using br As New SolidBrush(Color.Red), pn As New Pen(Color.Black)
+                    g.FillRectangle(br, 0, 0, Width, Height)
+                    ' Width - 1 and Height - 1 keep the right and bottom edges of the border
+                    ' inside the control.
+                    g.DrawRectangle(pn, 0, 0, Width - 1, Height - 1)
+                End Using
             Else
                 g.DrawImage(_Icon, 0, 0)
             End If
         Else
             If IsGraphicOn = False Then
-                g.FillRectangle(New SolidBrush(Color.Blue), 0, 0, Width, Height)
-                g.DrawRectangle(New Pen(Color.LawnGreen), 0, 0, Width - 1, Height - 1)
+                Using br As New SolidBrush(Color.Blue), pn As New Pen(Color.LawnGreen)
+                    g.FillRectangle(br, 0, 0, Width, Height)
+                    g.DrawRectangle(pn, 0, 0, Width - 1, Height - 1)
+                End Using
             Else
                 g.DrawImage(_IconOn, 0, 0)
             End If

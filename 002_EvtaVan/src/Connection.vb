@@ -101,7 +101,7 @@ Module Connection
             MsgBox(ex.Message)
             Application.Exit()
         Finally
-            CnSQL.Close()
+            If CnSQL IsNot Nothing Then CnSQL.Close()
         End Try
     End Sub
 

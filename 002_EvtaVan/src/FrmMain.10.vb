@@ -399,7 +399,7 @@ Partial Public Class FrmMain
                     End If
                 ElseIf InCallFormData2.CollingFormID = 4 Or InCallFormData2.CollingFormID = 5 Then
                     SumTxt.Text = InCallFormData2.FieldTwo
-                    pickStAR.Value = InCallFormData.FieldDte
+                    pickStAR.Value = InCallFormData2.FieldDte
                     If InCallFormData2.ComboOne = 1 Then
                         NegPos.Checked = True
                         NegPos.Text = "Pos"
@@ -514,7 +514,7 @@ Partial Public Class FrmMain
                     Else
                         If InCallFormData2.CollingFormID = 4 Or InCallFormData2.CollingFormID = 5 Then
                             SumTxt.Text = InCallFormData2.FieldTwo
-                            pickStAR.Value = InCallFormData.FieldDte
+                            pickStAR.Value = InCallFormData2.FieldDte
                         End If
                     End If
 
@@ -583,14 +583,15 @@ Partial Public Class FrmMain
         Try
             CnSQL.Open()
 
+            ' A refused name leaves the edit form open; Finally still closes the connection.
             If BudTxt.Text = "" Then
                 MessageBox.Show(GetControlText("FrmMain", "MsgCatDescrEmpty", CurrentLang), "Money Expert")
-                Exit Try
+                Exit Sub
             End If
 
             If Len(BudTxt.Text) > 50 Then
                 MessageBox.Show(GetControlText("FrmMain", "MsgCatDescrMoreThan50", CurrentLang), "Money Expert")
-                Exit Try
+                Exit Sub
             End If
 
             ' The row is taken from the grid's current LineDataIndex at save time, not from
@@ -610,7 +611,7 @@ Partial Public Class FrmMain
         End Try
 
         ' These steps come after End Try, so the refill and the return to the Register form happen
-        ' even when a check stopped the update or it failed.
+        ' even when the update failed.
         TransTypes_Clear()
 
         Budgets_Clear()

@@ -184,8 +184,9 @@ Partial Public Class FrmMain
 
             ' Format drops the time of day, so both bounds are whole dates and the range includes
             ' both ends. DataTable.Select reads a #...# literal month first whatever the device
-            ' culture, hence the fixed MM/dd/yy pattern.
-            ArrayRow = Ds.Tables("TblRegister").Select("AccountID = " + CStr(Account) + " AND Dte >= #" + Format(StartDate, "MM/dd/yy") + "# AND Dte <= #" + Format(EndDate, "MM/dd/yy") + "#")
+            ' culture, hence the fixed MM/dd/yy pattern, written with the invariant culture so that
+            ' the device's date separator and calendar don't change it.
+            ArrayRow = Ds.Tables("TblRegister").Select("AccountID = " + CStr(Account) + " AND Dte >= #" + StartDate.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) + "# AND Dte <= #" + EndDate.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) + "#")
 
             Dim oRow As System.Data.DataRow
             For Each oRow In ArrayRow
@@ -194,7 +195,7 @@ Partial Public Class FrmMain
 
             ' Rows dated before StartDate go to TmpOpRegister to build each budget's opening. Rows
             ' after EndDate land in neither table, so they never reach any total.
-            ArrayRow = Ds.Tables("TblRegister").Select("AccountID = " + CStr(Account) + " AND Dte < #" + Format(StartDate, "MM/dd/yy") + "#")
+            ArrayRow = Ds.Tables("TblRegister").Select("AccountID = " + CStr(Account) + " AND Dte < #" + StartDate.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) + "#")
 
             For Each oRow In ArrayRow
                 Ds.Tables("TmpOpRegister").ImportRow(oRow)
@@ -339,6 +340,8 @@ NextBudget:
 
         Catch ex As Exception
             MessageBox.Show(ex.Message)
+            Ds.Tables("TmpRegister").Clear()
+            Ds.Tables("TmpOpRegister").Clear()
         End Try
         ' This runs even after an error was shown, so whatever was built up to that point is still
         ' displayed.

@@ -126,23 +126,23 @@ Partial Public Class FrmMain
                     ' The HTML table has four columns and uses them like the CSV. A level-one name
                     ' sits in column 1 with its balance in column 2. Each lower level shifts one
                     ' column to the right.
-                    writer.WriteLine("<TABLE><TR bgcolor='red'><TD><strong><font color='white'>" & xmlDoc.ChildNodes(0).Attributes("Description").Value & "</font></strong></TD><TD></TD><TD></TD><TD></TD></TR>")
+                    writer.WriteLine("<TABLE><TR bgcolor='red'><TD><strong><font color='white'>" & Net.WebUtility.HtmlEncode(xmlDoc.ChildNodes(0).Attributes("Description").Value) & "</font></strong></TD><TD></TD><TD></TD><TD></TD></TR>")
 
                     For Each xmlNode1 As Xml.XmlNode In xmlDoc.ChildNodes(0).ChildNodes
                         If xmlNode1.Attributes.Count <> 0 Then
                             writer.WriteLine("<TR bgcolor='green'>")
-                            writer.WriteLine("<TD><font color='white'>" & xmlNode1.Attributes("Name").Value & "</font></TD><TD><font color='white'>" & xmlNode1.Attributes("Balance").Value & "</font></TD><TD></TD><TD></TD>")
+                            writer.WriteLine("<TD><font color='white'>" & Net.WebUtility.HtmlEncode(xmlNode1.Attributes("Name").Value) & "</font></TD><TD><font color='white'>" & xmlNode1.Attributes("Balance").Value & "</font></TD><TD></TD><TD></TD>")
                             writer.WriteLine("</TR>")
                         End If
 
                         For Each xmlNode2 As Xml.XmlNode In xmlNode1.ChildNodes
                             writer.WriteLine("<TR>")
-                            writer.WriteLine("<TD></TD><TD>" & xmlNode2.Attributes("Name").Value & "</TD><TD>" & xmlNode2.Attributes("Balance").Value & "</TD><TD></TD>")
+                            writer.WriteLine("<TD></TD><TD>" & Net.WebUtility.HtmlEncode(xmlNode2.Attributes("Name").Value) & "</TD><TD>" & xmlNode2.Attributes("Balance").Value & "</TD><TD></TD>")
                             writer.WriteLine("</TR>")
 
                             For Each xmlNode3 As Xml.XmlNode In xmlNode2.ChildNodes
                                 writer.WriteLine("<TR>")
-                                writer.WriteLine("<TD></TD><TD></TD><TD>" & xmlNode3.Attributes("Name").Value & "</TD><TD>" & xmlNode3.Attributes("Balance").Value & "</TD>")
+                                writer.WriteLine("<TD></TD><TD></TD><TD>" & Net.WebUtility.HtmlEncode(xmlNode3.Attributes("Name").Value) & "</TD><TD>" & xmlNode3.Attributes("Balance").Value & "</TD>")
                                 writer.WriteLine("</TR>")
                             Next xmlNode3
                         Next xmlNode2

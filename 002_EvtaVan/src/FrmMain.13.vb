@@ -68,13 +68,13 @@ Partial Public Class FrmMain
             ' Rows dated before StartDate feed the opening sums, and rows from StartDate through
             ' EndDate feed the period. The two ranges don't overlap, so no register row is counted
             ' in both.
-            arrselect = Ds.Tables.Item("TblRegister").Select("Dte<#" & Format(StartDate, "MM/dd/yy") & "#")
+            arrselect = Ds.Tables.Item("TblRegister").Select("Dte<#" & StartDate.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & "#")
 
             For Each Rcd In arrselect
                 Ds.Tables.Item("TmpOpRegister").ImportRow(Rcd)
             Next Rcd
 
-            arrselect = Ds.Tables.Item("TblRegister").Select("Dte>=#" & Format(StartDate, "MM/dd/yy") & "# AND Dte<=#" & Format(EndDate, "MM/dd/yy") & "#")
+            arrselect = Ds.Tables.Item("TblRegister").Select("Dte>=#" & StartDate.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & "# AND Dte<=#" & EndDate.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & "#")
 
             For Each Rcd In arrselect
                 Ds.Tables.Item("TmpRegister").ImportRow(Rcd)
@@ -241,6 +241,8 @@ Partial Public Class FrmMain
             RpAcc11.Nodes.Add(TotNde)
         Catch ex As Exception
             MessageBox.Show(ex.Message)
+            Ds.Tables.Item("TmpOpRegister").Clear()
+            Ds.Tables.Item("TmpRegister").Clear()
         End Try
 
 
@@ -376,25 +378,25 @@ Partial Public Class FrmMain
                     w.WriteLine("<HTML>")
                     w.WriteLine("<BODY>")
                     'start table and add root
-                    w.WriteLine("<TABLE><TR bgcolor='red'><TD><strong><font color='white'>" & xmlDoc.ChildNodes.Item(0).Attributes("Name").Value & "</font></strong></TD><TD></TD><TD></TD><TD></TD></TR>")
+                    w.WriteLine("<TABLE><TR bgcolor='red'><TD><strong><font color='white'>" & Net.WebUtility.HtmlEncode(xmlDoc.ChildNodes.Item(0).Attributes("Name").Value) & "</font></strong></TD><TD></TD><TD></TD><TD></TD></TR>")
                     ' This is the same walk as the CSV export. Depth is shown by which of the four
                     ' cells holds the name.
                     For Each Hnde0 In xmlDoc.ChildNodes.Item(0).ChildNodes
                         'accounts
                         If Hnde0.Attributes.Count Then
                             w.WriteLine("<TR bgcolor='green'>")
-                            w.WriteLine("<TD><font color='white'>" & Hnde0.Attributes("Name").Value & "</font></TD><TD><font color='white'>" & Hnde0.Attributes("Balance").Value & "</font></TD><TD></TD><TD></TD>")
+                            w.WriteLine("<TD><font color='white'>" & Net.WebUtility.HtmlEncode(Hnde0.Attributes("Name").Value) & "</font></TD><TD><font color='white'>" & Hnde0.Attributes("Balance").Value & "</font></TD><TD></TD><TD></TD>")
                             w.WriteLine("</TR>")
                         End If
                         For Each Hnde1 In Hnde0.ChildNodes
                             'balances
                             w.WriteLine("<TR>")
-                            w.WriteLine("<TD></TD><TD>" & Hnde1.Attributes("Name").Value & "</TD><TD>" & Hnde1.Attributes("Balance").Value & "</TD><TD></TD>")
+                            w.WriteLine("<TD></TD><TD>" & Net.WebUtility.HtmlEncode(Hnde1.Attributes("Name").Value) & "</TD><TD>" & Hnde1.Attributes("Balance").Value & "</TD><TD></TD>")
                             w.WriteLine("</TR>")
                             For Each Hnde2 In Hnde1.ChildNodes
                                 'balance detail
                                 w.WriteLine("<TR>")
-                                w.WriteLine("<TD></TD><TD></TD><TD>" & Hnde2.Attributes("Name").Value & "</TD><TD>" & Hnde2.Attributes("Balance").Value & "</TD>")
+                                w.WriteLine("<TD></TD><TD></TD><TD>" & Net.WebUtility.HtmlEncode(Hnde2.Attributes("Name").Value) & "</TD><TD>" & Hnde2.Attributes("Balance").Value & "</TD>")
                                 w.WriteLine("</TR>")
                             Next
                         Next

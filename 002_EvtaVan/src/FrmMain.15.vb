@@ -37,13 +37,13 @@ Partial Public Class FrmMain
         RpAcc11.Nodes.Clear()
 
         'Chargement des d°Œbuts d°Œpenses/rec°Œttes avant StartDate
-        Dim TmpRows() As DataRow = Ds.Tables("TblRegister").Select("Dte<#" & Format(StartDate, "MM/dd/yy") & "#")
+        Dim TmpRows() As DataRow = Ds.Tables("TblRegister").Select("Dte<#" & StartDate.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & "#")
         For Each Row2 In TmpRows
             Ds.Tables("TmpOpRegister").ImportRow(Row2)
         Next
 
         'Chargement des d°Œpenses/rec°Œttes de la p°Œriode
-        TmpRows = Ds.Tables("TblRegister").Select("Dte>=#" & Format(StartDate, "MM/dd/yy") & "# AND Dte<=#" & Format(EndDate, "MM/dd/yy") & "#")
+        TmpRows = Ds.Tables("TblRegister").Select("Dte>=#" & StartDate.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & "# AND Dte<=#" & EndDate.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & "#")
         For Each Row2 In TmpRows
             Ds.Tables("TmpRegister").ImportRow(Row2)
         Next
@@ -246,6 +246,9 @@ Partial Public Class FrmMain
         Ds.Tables("TmpRegister").Clear()
 
         If Not HideTotalSdo = True Then
+            twoLvlItem = xmlDoc.CreateNode(System.Xml.XmlNodeType.Element, "Item", "")
+            twoLvlItem.Attributes.Append(xmlDoc.CreateAttribute("Name"))
+            twoLvlItem.Attributes.Append(xmlDoc.CreateAttribute("Balance"))
             catItem = twoLvlItem.Clone
             catItem.Attributes("Name").Value = Connection.GetControlText("FrmMain", "NotInCats", Connection.CurrentLang)
             catItem.Attributes("Balance").Value = ""
@@ -424,23 +427,23 @@ Partial Public Class FrmMain
                     fout.WriteLine("<BODY>")
                     ' The four cells of each row match the depths used in the CSV export: the
                     ' title, the group, the item and the sub-item with its balance.
-                    fout.WriteLine("<TABLE><TR bgcolor='red'><TD><strong><font color='white'>" & xmlDoc.ChildNodes(0).Attributes("Name").Value & "</font></strong></TD><TD></TD><TD></TD><TD></TD></TR>")
+                    fout.WriteLine("<TABLE><TR bgcolor='red'><TD><strong><font color='white'>" & Net.WebUtility.HtmlEncode(xmlDoc.ChildNodes(0).Attributes("Name").Value) & "</font></strong></TD><TD></TD><TD></TD><TD></TD></TR>")
 
                     For Each xnode As XmlNode In xmlDoc.ChildNodes(0).ChildNodes
                         If xnode.Attributes.Count <> 0 Then
                             fout.WriteLine("<TR bgcolor='green'>")
-                            fout.WriteLine("<TD><font color='white'>" & xnode.Attributes("Name").Value & "</font></TD><TD><font color='white'>" & xnode.Attributes("Balance").Value & "</font></TD><TD></TD><TD></TD>")
+                            fout.WriteLine("<TD><font color='white'>" & Net.WebUtility.HtmlEncode(xnode.Attributes("Name").Value) & "</font></TD><TD><font color='white'>" & xnode.Attributes("Balance").Value & "</font></TD><TD></TD><TD></TD>")
                             fout.WriteLine("</TR>")
                         End If
 
                         For Each xnode2 As XmlNode In xnode.ChildNodes
                             fout.WriteLine("<TR>")
-                            fout.WriteLine("<TD></TD><TD>" & xnode2.Attributes("Name").Value & "</TD><TD>" & xnode2.Attributes("Balance").Value & "</TD><TD></TD>")
+                            fout.WriteLine("<TD></TD><TD>" & Net.WebUtility.HtmlEncode(xnode2.Attributes("Name").Value) & "</TD><TD>" & xnode2.Attributes("Balance").Value & "</TD><TD></TD>")
                             fout.WriteLine("</TR>")
 
                             For Each xnode3 As XmlNode In xnode2.ChildNodes
                                 fout.WriteLine("<TR>")
-                                fout.WriteLine("<TD></TD><TD></TD><TD>" & xnode3.Attributes("Name").Value & "</TD><TD>" & xnode3.Attributes("Balance").Value & "</TD>")
+                                fout.WriteLine("<TD></TD><TD></TD><TD>" & Net.WebUtility.HtmlEncode(xnode3.Attributes("Name").Value) & "</TD><TD>" & xnode3.Attributes("Balance").Value & "</TD>")
                                 fout.WriteLine("</TR>")
                             Next
 

@@ -181,6 +181,7 @@ Partial Public Class FrmMain
             ' CreateSubKey makes sure the key exists, then the key is reopened writable before the
             ' value is set.
             R = Registry.LocalMachine.CreateSubKey("SOFTWARE\EVRAFEN\EvtaVan")
+            R.Dispose()
             R = Registry.LocalMachine.OpenSubKey("SOFTWARE\EVRAFEN\EvtaVan", True)
             R.SetValue("Language", Language)
             R.Dispose()
@@ -298,7 +299,7 @@ Partial Public Class FrmMain
 
                 If conNected = True Then
                     ' ActiveDate is already set to today, so if the recurring run throws, the
-                    ' error is dropped and the run is not retried until the date changes.
+                    ' error is shown and the run is not retried until the date changes.
                     Try
                         Execute_Recurring()
 
@@ -310,6 +311,7 @@ Partial Public Class FrmMain
                             Journal_Fact_Load(AccountSelected, SortJFstr)
                         End If
                     Catch Ex As Exception
+                        MessageBox.Show(Ex.Message)
                     End Try
                 End If
 
@@ -429,14 +431,17 @@ Partial Public Class FrmMain
         ' Tiles Barre.gif every 22 pixels, starting at x = 154, 176, 198 and 220. The next step,
         ' 242, is past 240, so only four tiles are drawn.
         While x <= 240
-            g.DrawImage(New Bitmap(asm.GetManifestResourceStream("EvtaVan.Barre.gif")), x, 0)
+            Using barre As New Bitmap(asm.GetManifestResourceStream("EvtaVan.Barre.gif"))
+                g.DrawImage(barre, x, 0)
+            End Using
             x = x + 22
         End While
         ' The header is drawn in GreenYellow and the balance in Gold. Both are right-aligned
         ' through StringPosition.
         g.DrawString(BalHeadLab.Text, BalHeadLab.Font, shADowBrush, BalHeadLab.Left + BalHeadLab.StringPosition, BalHeadLab.Top)
         g.DrawString(BalLab.Text, BalLab.Font, brush, BalLab.Left + BalLab.StringPosition, BalLab.Top)
-        g.Dispose()
+        shADowBrush.Dispose()
+        brush.Dispose()
     End Sub
 
 #End Region
@@ -474,6 +479,7 @@ Partial Public Class FrmMain
             ' The key is created first if needed, then reopened writable before HideTotals is
             ' written.
             R = Registry.LocalMachine.CreateSubKey("SOFTWARE\EVRAFEN\EvtaVan")
+            R.Dispose()
             R = Registry.LocalMachine.OpenSubKey("SOFTWARE\EVRAFEN\EvtaVan", True)
             R.SetValue("HideTotals", vAlue)
             R.Dispose()

@@ -337,6 +337,9 @@ Partial Public Class FrmMain
             DtA.Fill(Ds, "TblRegister")
             DtA.Dispose()
             cmd.Dispose()
+            ' The flag is set only after a fill that ran, so a failed one is retried by the If Not
+            ' checks.
+            RegisterFilled = True
 
         Catch ex2 As SqlCeException
 
@@ -353,10 +356,6 @@ Partial Public Class FrmMain
         Finally
             If CnSQL.State = ConnectionState.Open Then CnSQL.Close()
         End Try
-
-        ' This flag is set outside the Try block, so it becomes True even when the fill failed and
-        ' only a message was shown. The If Not checks will then not retry the load.
-        RegisterFilled = True
 
     End Sub
 
@@ -385,6 +384,7 @@ Partial Public Class FrmMain
             DtA.Fill(Ds, "TblAccounts")
             DtA.Dispose()
             cmd.Dispose()
+            AccountsFilled = True
         Catch ex2 As SqlCeException
             Dim myM2 As SqlCeException = CType(ex2, SqlCeException)
             MsgBox(myM2.Message)
@@ -393,8 +393,6 @@ Partial Public Class FrmMain
         Finally
             If CnSQL.State = ConnectionState.Open Then CnSQL.Close()
         End Try
-
-        AccountsFilled = True
 
     End Sub
 
@@ -424,6 +422,7 @@ Partial Public Class FrmMain
             DtA.Fill(Ds, "TblTransactionTypes")
             DtA.Dispose()
             cmd.Dispose()
+            TransactionTypesFilled = True
 
         Catch ex2 As SqlCeException
 
@@ -440,8 +439,6 @@ Partial Public Class FrmMain
         Finally
             If CnSQL.State = ConnectionState.Open Then CnSQL.Close()
         End Try
-
-        TransactionTypesFilled = True
 
     End Sub
 
@@ -469,6 +466,8 @@ Partial Public Class FrmMain
             DtA.Fill(Ds, "TblBudgets")
             DtA.Dispose()
             cmd.Dispose()
+            ' As in the other fills; Fill_Recurrings sets no flag.
+            BudgetsFilled = True
         Catch ex2 As SqlCeException
             Dim myM2 As SqlCeException = CType(ex2, SqlCeException)
             MsgBox(myM2.Message)
@@ -477,9 +476,6 @@ Partial Public Class FrmMain
         Finally
             If CnSQL.State = ConnectionState.Open Then CnSQL.Close()
         End Try
-
-        ' Set unconditionally, as in the other fills. Fill_Recurrings sets no flag.
-        BudgetsFilled = True
 
     End Sub
 

@@ -120,7 +120,7 @@ Partial Public Class FrmMain
                     ' DataTable filter date literals between # are read in US month/day order
                     ' whatever the device culture, so the period start is formatted MM/dd/yy
                     ' rather than with the local date format.
-                    Rowlist = Ds.Tables("TblRegister").Select("AccountID = " & Account & " AND Dte < #" & Format(dateMyB, "MM/dd/yy") & "#")
+                    Rowlist = Ds.Tables("TblRegister").Select("AccountID = " & Account & " AND Dte < #" & dateMyB.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & "#")
                     For Each Row In Rowlist
                         Ds.Tables("TmpRegister").ImportRow(Row)
                     Next
@@ -145,7 +145,7 @@ Partial Public Class FrmMain
 
                     Ds.Tables("TmpRegister").Clear()
 
-                    Rowlist = Ds.Tables("TblRegister").Select("AccountID=" & Account & " AND Dte >=#" & Format(dateMyB, "MM/dd/yy") & "#")
+                    Rowlist = Ds.Tables("TblRegister").Select("AccountID=" & Account & " AND Dte >=#" & dateMyB.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & "#")
                     For Each Row In Rowlist
                         Ds.Tables("TmpRegister").ImportRow(Row)
                     Next
@@ -239,6 +239,7 @@ Partial Public Class FrmMain
 
         Catch ex As Exception
             MsgBox(ex.ToString)
+            Ds.Tables("TmpRegister").Clear()
         End Try
 
         ' The total is the account's OpBal, plus the sum of entries before the period, plus the

@@ -104,6 +104,8 @@ Partial Public Class FrmMain
             Finally
                 Connection.CnSQL.Close()
             End Try
+            ' A form that failed to load was never shown, and its default sum and date are not written.
+            If dc.DialogResult = DialogResult.None Then dc.Dispose() : Exit Sub
 
             ' The wait cursor stays on until the register and journal have been reloaded after
             ' the update.
@@ -125,14 +127,14 @@ Partial Public Class FrmMain
                 ' The pair shares one TransferID. The entry whose RegID equals that TransferID
                 ' gets the negated sum, and the other entry gets the plain sum. For a text of
                 ' 12.50, the first row stores -12.50 and the second stores 12.50.
-                SQLstr = "UPDATE TblRegister SET FldSum = CONVERT(MONEY, @Sum), Dte = CONVERT(DATETIME, '" & Format(DSTo, "MM/dd/yy") & "') WHERE RegID = " & TransferID & " AND TransferID = " & TransferID
+                SQLstr = "UPDATE TblRegister SET FldSum = CONVERT(MONEY, @Sum), Dte = CONVERT(DATETIME, '" & DSTo.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & "') WHERE RegID = " & TransferID & " AND TransferID = " & TransferID
                 cmd.CommandText = SQLstr
                 cmd.Parameters.Add(New SqlCeParameter("@Sum", "-" & dc.SumTxt.Text))
                 cmd.ExecuteNonQuery()
                 ' The same command is reused for the second UPDATE, so the first @Sum has to
                 ' be removed before the next one is added.
                 cmd.Parameters.Clear()
-                SQLstr = "UPDATE TblRegister SET FldSum = CONVERT(MONEY, @Sum), Dte = CONVERT(DATETIME, '" & Format(DSTo, "MM/dd/yy") & "') WHERE RegID <> " & TransferID & " AND TransferID = " & TransferID
+                SQLstr = "UPDATE TblRegister SET FldSum = CONVERT(MONEY, @Sum), Dte = CONVERT(DATETIME, '" & DSTo.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & "') WHERE RegID <> " & TransferID & " AND TransferID = " & TransferID
                 cmd.CommandText = SQLstr
                 cmd.Parameters.Add(New SqlCeParameter("@Sum", dc.SumTxt.Text))
                 cmd.ExecuteNonQuery()
@@ -182,22 +184,24 @@ Partial Public Class FrmMain
                     CmbID = row("BudgetID")
                 Next
                 Dim count As Integer
-                For count = 1 To BudCmb.Items.Count
+                ' Index 0 of both lists is the "AddNew" text. An item that is not listed leaves
+                ' its list unchosen.
+                For count = 1 To BudCmb.Items.Count - 1
                     LI = BudCmb.Items.Item(count)
                     If LI.ID = CmbID Then
                         Exit For
                     End If
                 Next
-                BudCmb.SelectedIndex = count
+                If count < BudCmb.Items.Count Then BudCmb.SelectedIndex = count
 
-                For count = 1 To TransCmb.Items.Count
+                For count = 1 To TransCmb.Items.Count - 1
                     LI = TransCmb.Items.Item(count)
                     If LI.ID = TransID Then
                         Exit For
                     End If
                 Next
 
-                TransCmb.SelectedIndex = count
+                If count < TransCmb.Items.Count Then TransCmb.SelectedIndex = count
 
                 DSTo = JFGrid.SelectedItemValue(1)
                 pickStAR.Value = DSTo
@@ -481,9 +485,9 @@ Partial Public Class FrmMain
             ' text.
             sqlstr = "INSERT INTO TblRecurrings (RecTransactionTypeID, Periodicity, DebetID, CreditID, " & _
                     "Starts, Ends, Amount, ExecutedUpTo) VALUES (" & TrID & ", " & RecPeriod & ", " & _
-                    DebetID & ", " & CredID & ", CONVERT(DATETIME, '" & Format(dstStart, "MM/dd/yy") & _
-                    "'), CONVERT(DATETIME, '" & Format(dstEnd, "MM/dd/yy") & "'), CONVERT(MONEY, '" & AmountDigit & _
-                    "'), CONVERT(DATETIME, '" & Format(dstStart, "MM/dd/yy") & "'))"
+                    DebetID & ", " & CredID & ", CONVERT(DATETIME, '" & dstStart.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & _
+                    "'), CONVERT(DATETIME, '" & dstEnd.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & "'), CONVERT(MONEY, '" & AmountDigit & _
+                    "'), CONVERT(DATETIME, '" & dstStart.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & "'))"
             cmd = New SqlCeCommand(sqlstr, Connection.CnSQL)
             cmd.ExecuteNonQuery()
             cmd.Dispose()

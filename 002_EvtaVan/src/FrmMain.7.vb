@@ -33,7 +33,7 @@ Partial Public Class FrmMain
         Try
             Connection.CnSQL.Open()
             'Создаём строку для получения списка полей
-            erText = "SELECT * FROM TblRecurrings WHERE ExecutedUpTo <= CONVERT(DATETIME, '" & Format(Now(), "MM/dd/yy") & "')"
+            erText = "SELECT * FROM TblRecurrings WHERE ExecutedUpTo <= CONVERT(DATETIME, '" & Now().ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & "')"
             ' This picks every template whose last executed date is today or earlier. Dates are
             ' written month first with a two-digit year, as everywhere in this file.
             cmd = New SqlCeCommand(erText, Connection.CnSQL)
@@ -69,8 +69,8 @@ Partial Public Class FrmMain
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         Finally
-            reader.Close()
-            cmd.Dispose()
+            If reader IsNot Nothing Then reader.Close()
+            If cmd IsNot Nothing Then cmd.Dispose()
             Connection.CnSQL.Close()
         End Try
 
@@ -167,7 +167,7 @@ Partial Public Class FrmMain
                     Dim recurrID As Integer = 0
                     ' Rows inserted here carry only a date, so an equal Dte with the same
                     ' RecurringID means this step was already posted.
-                    erText = "SELECT RecurringID FROM TblRegister WHERE RecurringID = " & recs(i).RecID & " AND Dte = CONVERT(DATETIME, '" & Format(dates(X), "MM/dd/yy") & "')"
+                    erText = "SELECT RecurringID FROM TblRegister WHERE RecurringID = " & recs(i).RecID & " AND Dte = CONVERT(DATETIME, '" & dates(X).ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & "')"
                     cmd.CommandText = erText
                     reader = cmd.ExecuteReader()
                     While reader.Read
@@ -181,14 +181,14 @@ Partial Public Class FrmMain
                     End If
                     'если записи нет - добавляем её в БД
                     If recs(i).CreditID = 0 Then
-                        erText = "INSERT INTO TblRegister (Dte, TransactionType, FldSum, AccountID, TransferID, RecurringID) VALUES (CONVERT(DATETIME, '" & Format(dates(X), "MM/dd/yy") & "'), " & recs(i).RecTransactionTypeID & ", CONVERT(MONEY, '" & recs(i).Amount & "'), " & recs(i).DebetID & ", 0, " & recs(i).RecID & ")"
+                        erText = "INSERT INTO TblRegister (Dte, TransactionType, FldSum, AccountID, TransferID, RecurringID) VALUES (CONVERT(DATETIME, '" & dates(X).ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & "'), " & recs(i).RecTransactionTypeID & ", CONVERT(MONEY, '" & recs(i).Amount & "'), " & recs(i).DebetID & ", 0, " & recs(i).RecID & ")"
                         cmd.CommandText = erText
                         cmd.ExecuteNonQuery()
                     Else        'Если перевод
                         Dim transfID As Integer = 0                 'ID регистра, которым перевод проводился ранее
                         'Записываем первый регистр
                         Dim sum As String = Replace(recs(i).Amount, "-", "")
-                        erText = "INSERT INTO TblRegister (Dte, TransactionType, FldSum, AccountID, TransferID, RecurringID) VALUES (CONVERT(DATETIME, '" & Format(dates(X), "MM/dd/yy") & "'), " & recs(i).RecTransactionTypeID & ", CONVERT(MONEY, '-" & sum & "'), " & recs(i).DebetID & ", 0, " & recs(i).RecID & ")"
+                        erText = "INSERT INTO TblRegister (Dte, TransactionType, FldSum, AccountID, TransferID, RecurringID) VALUES (CONVERT(DATETIME, '" & dates(X).ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & "'), " & recs(i).RecTransactionTypeID & ", CONVERT(MONEY, '-" & sum & "'), " & recs(i).DebetID & ", 0, " & recs(i).RecID & ")"
                         cmd.CommandText = erText
                         cmd.ExecuteNonQuery()
 
@@ -207,7 +207,7 @@ Partial Public Class FrmMain
                         cmd.CommandText = erText
                         cmd.ExecuteNonQuery()
                         'end of Transfer processing secondstep
-                        erText = "INSERT INTO TblRegister (Dte, TransactionType, FldSum, AccountID, TransferID, RecurringID) VALUES (CONVERT(DATETIME, '" & Format(dates(X), "MM/dd/yy") & "'), " & recs(i).RecTransactionTypeID & ", CONVERT(MONEY, '" & sum & "'), " & recs(i).CreditID & ", " & transfID & ", " & recs(i).RecID & ")"
+                        erText = "INSERT INTO TblRegister (Dte, TransactionType, FldSum, AccountID, TransferID, RecurringID) VALUES (CONVERT(DATETIME, '" & dates(X).ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & "'), " & recs(i).RecTransactionTypeID & ", CONVERT(MONEY, '" & sum & "'), " & recs(i).CreditID & ", " & transfID & ", " & recs(i).RecID & ")"
                         cmd.CommandText = erText
                         cmd.ExecuteNonQuery()
                     End If
@@ -216,6 +216,7 @@ Partial Public Class FrmMain
                 Catch ex As SqlCeException
                     trans.Rollback()
                     MessageBox.Show(ex.Message)
+                    If X <= Times Then Times = Math.Max(X - 1, 0)
                 Finally
                     trans.Dispose()
                     cmd.Dispose()
@@ -227,9 +228,10 @@ Partial Public Class FrmMain
             'Update the table and fill with last record's date
             Try
                 Connection.CnSQL.Open()
-                ' ExecutedUpTo moves to the last generated step, which is on or before toDate.
-                ' When Times is 0 it stays unchanged.
-                erText = "UPDATE TblRecurrings SET ExecutedUpTo = CONVERT(DATETIME,'" & Format(dates(Times), "MM/dd/yy") & "') WHERE RecID = " & recs(i).RecID
+                ' ExecutedUpTo moves to the last generated step, which is on or before toDate, or
+                ' to the step before the first one whose posting failed. When Times is 0 it
+                ' stays unchanged.
+                erText = "UPDATE TblRecurrings SET ExecutedUpTo = CONVERT(DATETIME,'" & dates(Times).ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & "') WHERE RecID = " & recs(i).RecID
                 cmd = New SqlCeCommand(erText, Connection.CnSQL)
                 cmd.ExecuteNonQuery()
                 cmd.Dispose()
@@ -401,7 +403,7 @@ Partial Public Class FrmMain
 
             recForm.pickEnAR.Value = endD
 
-            For i = 0 To recForm.CmbPeriods.Items.Count
+            For i = 0 To recForm.CmbPeriods.Items.Count - 1
                 If (CType(recForm.CmbPeriods.Items(i), EvtaVan.EVRAFEN.Utilities.ListItem)).ID = periodicityID Then
                     recForm.CmbPeriods.SelectedIndex = i
                     Exit For
@@ -439,7 +441,7 @@ Partial Public Class FrmMain
             startD = lastD
             ' Starts and ExecutedUpTo are both set to the picked start date, so Execute_Recurring
             ' counts steps from it and posts that date itself unless a row already exists for it.
-            ErText = "UPDATE TblRecurrings SET Starts = CONVERT(DATETIME, '" & Format(startD, "MM/dd/yy") & "'), Ends = CONVERT(DATETIME, '" & Format(endD, "MM/dd/yy") & "'), ExecutedUpTo = CONVERT(DATETIME, '" & Format(lastD, "MM/dd/yy") & "'), Periodicity = " & periodicityID & ", Amount = CONVERT(MONEY, '" & tmpmoney & "') WHERE RecID = " & RecID
+            ErText = "UPDATE TblRecurrings SET Starts = CONVERT(DATETIME, '" & startD.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & "'), Ends = CONVERT(DATETIME, '" & endD.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & "'), ExecutedUpTo = CONVERT(DATETIME, '" & lastD.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & "'), Periodicity = " & periodicityID & ", Amount = CONVERT(MONEY, '" & tmpmoney & "') WHERE RecID = " & RecID
             cmd = New SqlCeCommand(ErText, Connection.CnSQL)
             cmd.ExecuteNonQuery()
         Catch ex As SqlCeException

@@ -394,7 +394,7 @@ Partial Public Class FrmMain
             CnSQL.Open()
             ' The date goes into the SQL text as MM/dd/yy, and the database reads it back through
             ' CONVERT(DATETIME).
-            Dim ValDte As String = Format(pickStAR.Value, "MM/dd/yy")
+            Dim ValDte As String = pickStAR.Value.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture)
             Try
                 Dim TransCmbx_Item As EVRAFEN.Utilities.ListItem = TransCmb.SelectedItem
                 MJF.Trans = TransCmbx_Item.ID
@@ -458,7 +458,7 @@ Partial Public Class FrmMain
                     ' The first row of a transfer gets its own RegID as TransferID. The second row
                     ' is inserted with the same value, so both halves of the transfer share one
                     ' TransferID.
-                    str = "UPDATE TblRegister SET TransferID = " & RegInd & "WHERE RegID = " & RegInd
+                    str = "UPDATE TblRegister SET TransferID = " & RegInd & " WHERE RegID = " & RegInd
                     CM1.CommandText = str : CM1.ExecuteNonQuery()
                     str = "INSERT TblRegister(Dte,TransactionType,FldSum,AccountID, TransferID, RecurringID) VALUES(CONVERT(DATETIME, '" & ValDte & "'), " & MJF.Trans & ", CONVERT(MONEY, @FldSum), " & CreditValue & ", " & RegInd & ", 0)"
                     CM1.CommandText = str
@@ -471,6 +471,7 @@ Partial Public Class FrmMain
                     AccountSelected = DebetValue                                  'Set AccountSelected to Debet account after transfer
                 Catch ex As SqlCeException
                     transaction.Rollback()
+                    MsgBox("SQL: " & ex.Message)
                 Finally
                     transaction.Dispose() : CM1.Dispose()
                 End Try

@@ -28,7 +28,7 @@ Partial Public Class FrmMain
 
             ' The date is sent as text in month/day/two-digit-year order, which is the order
             ' CONVERT(DATETIME) has to read it in.
-            JFDate = Format(pickStAR.Value, "MM/dd/yy")
+            JFDate = pickStAR.Value.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture)
             Try
                 temp_trans = CType(TransCmb.SelectedItem, EVRAFEN.Utilities.ListItem).ID
 
@@ -277,8 +277,8 @@ Partial Public Class FrmMain
                     MsgBox(exinner.Message)
                 End Try
             Finally
-                tmpTrans.Dispose()
-                tmpCmd.Dispose()
+                If tmpTrans IsNot Nothing Then tmpTrans.Dispose()
+                If tmpCmd IsNot Nothing Then tmpCmd.Dispose()
                 CnSQL.Close()
             End Try
 

@@ -73,7 +73,7 @@ Partial Public Class FrmMain
         ReturnValue = CreateProcess(ExeName, CmdLine, IntPtr.Zero, IntPtr.Zero, 0, &H0, IntPtr.Zero, IntPtr.Zero, si, pi)
 
 
-        Return True
+        Return ReturnValue <> 0
 
     End Function
 

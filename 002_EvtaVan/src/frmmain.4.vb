@@ -196,7 +196,7 @@ Partial Public Class FrmMain
 
     Private Sub PointToTrDescr(ByVal Descr As String)
 
-        For i As Integer = 1 To TransCmb.Items.Count
+        For i As Integer = 1 To TransCmb.Items.Count - 1
             Dim li As ListItem = CType(TransCmb.Items(i), ListItem)
             If li.Value = Descr Then
                 TransCmb.SelectedIndex = i
@@ -434,8 +434,8 @@ Partial Public Class FrmMain
                     MsgBox(ex2.Message)
                 End Try
             Finally
-                MyTrTransaction.Dispose()
-                MyTrCommand.Dispose()
+                If MyTrTransaction IsNot Nothing Then MyTrTransaction.Dispose()
+                If MyTrCommand IsNot Nothing Then MyTrCommand.Dispose()
                 CnSQL.Close()
             End Try
 
@@ -478,25 +478,26 @@ Partial Public Class FrmMain
         'select the proper budget to display and store in combo box
         Dim SelBud As Integer
         Dim li As ListItem
-        ' The search starts at 1 to skip the "Add new" string at index 0.
-        For SelBud = 1 To BudCmb.Items.Count
+        ' The search starts at 1 to skip the "Add new" string at index 0. A budget that is not
+        ' listed leaves the list unchosen.
+        For SelBud = 1 To BudCmb.Items.Count - 1
             li = CType(BudCmb.Items(SelBud), ListItem)
             If li.ID = SelBudId Then
                 Exit For
             End If
         Next
-        BudCmb.SelectedIndex = SelBud
+        If SelBud < BudCmb.Items.Count Then BudCmb.SelectedIndex = SelBud
 
         ' The grid holds the type's display text, not its ID, so the type is found by comparing
-        ' text.
+        ' text. A text that no kind has leaves the list unchosen.
         Dim v As Integer
-        For v = 0 To TypeCmb.Items.Count
+        For v = 0 To TypeCmb.Items.Count - 1
             li = CType(TypeCmb.Items(v), ListItem)
             If li.Value = MyGrid.SelectedItemValue(2) Then
                 Exit For
             End If
         Next
-        TypeCmb.SelectedIndex = v
+        If v < TypeCmb.Items.Count Then TypeCmb.SelectedIndex = v
 
         ' The type is locked while editing, so the update writes back the type shown.
         TypeCmb.Enabled = False
@@ -598,6 +599,7 @@ Partial Public Class FrmMain
             ' The value is stored as text and read back with CInt.
             Dim oRk As RegistryKey = Registry.LocalMachine.CreateSubKey( _
                 "SOFTWARE\EVRAFEN\EvtaVan")
+            oRk.Dispose()
 
             oRk = Registry.LocalMachine.OpenSubKey( _
             "SOFTWARE\EVRAFEN\EvtaVan", True)
@@ -659,6 +661,7 @@ Partial Public Class FrmMain
             ' period is stored as text.
             Dim oRk As RegistryKey = Registry.LocalMachine.CreateSubKey( _
                 "SOFTWARE\EVRAFEN\EvtaVan")
+            oRk.Dispose()
 
             oRk = Registry.LocalMachine.OpenSubKey( _
             "SOFTWARE\EVRAFEN\EvtaVan", True)

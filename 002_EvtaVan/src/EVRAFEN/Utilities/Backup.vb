@@ -24,6 +24,8 @@ Namespace EVRAFEN.Utilities
                 End With
             Catch ex As Exception
                 MessageBox.Show(GetControlText("Backup", "MsgBackupFailed", CurrentLang), "Money Expert", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
+            Finally
+                dlg.Dispose()
             End Try
         End Sub
 
@@ -44,6 +46,8 @@ Namespace EVRAFEN.Utilities
                 End With
             Catch ex As Exception
                 MessageBox.Show(GetControlText("Backup", "MsgRestoreFailed", CurrentLang), "Money Expert", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
+            Finally
+                dlg.Dispose()
             End Try
         End Sub
     End Class
