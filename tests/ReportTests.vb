@@ -114,14 +114,15 @@ Public Class ReportTests
             Threading.Thread.CurrentThread.CurrentCulture = culture
         End Try
         ' A budget whose icon can't be shown stops the load; the next load counts each entry once.
+        Dim reload() As String = {"TransTypes_Clear", "Budgets_Clear", "Fill_Budgets", "Fill_TransTypes"}
         Execute("UPDATE TblBudgets SET IconID = 99 WHERE BudDescr = 'Work'")
-        For Each fill As String In New String() {"TransTypes_Clear", "Budgets_Clear", "Fill_Budgets", "Fill_TransTypes"}
+        For Each fill As String In reload
             Run(main, fill)
         Next
         Run(main, "BtnAccRefresh_Click")
         Assert.That(Messages, [Is].Not.Empty)
         Execute("UPDATE TblBudgets SET IconID = 13 WHERE BudDescr = 'Work'")
-        For Each fill As String In New String() {"TransTypes_Clear", "Budgets_Clear", "Fill_Budgets", "Fill_TransTypes"}
+        For Each fill As String In reload
             Run(main, fill)
         Next
         Run(main, "BtnAccRefresh_Click")
