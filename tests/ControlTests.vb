@@ -31,16 +31,16 @@ Public Class ControlTests
             Paint(inner)
             ' Scrolled by three lines of 15, wherever the grid stands on its parent.
             bar.Value = 45
-            Assert.That(GetField(inner, "FirstItemToDisplay"), [Is].EqualTo(3))
-            Assert.That(GetField(inner, "LastItemToDisplay"), [Is].EqualTo(13))
+            Assert.That(GetField(inner, "FirstLineToDisplay"), [Is].EqualTo(3))
+            Assert.That(GetField(inner, "LastLineToDisplay"), [Is].EqualTo(13))
             ' A resize keeps the scrolled view.
             bar.Value = 15
             grid.Height = 157
-            Assert.That(GetField(inner, "FirstItemToDisplay"), [Is].EqualTo(1))
-            Assert.That(GetField(inner, "LastItemToDisplay"), [Is].EqualTo(11))
+            Assert.That(GetField(inner, "FirstLineToDisplay"), [Is].EqualTo(1))
+            Assert.That(GetField(inner, "LastLineToDisplay"), [Is].EqualTo(11))
             ' A view that starts past the last line paints an empty grid.
-            SetField(inner, "FirstItemToDisplay", 40)
-            SetField(inner, "LastItemToDisplay", 46)
+            SetField(inner, "FirstLineToDisplay", 40)
+            SetField(inner, "LastLineToDisplay", 46)
             Paint(inner)
         End Using
     End Sub

@@ -2,14 +2,14 @@ Namespace EVRAFEN.Controls
     Public Class CustomizedGrid
         Friend Diff As Integer
         Private Structure SupGridColumn
-            Public ColumnWith As Integer
+            Public ColumnWidth As Integer
             Public ColumnLeft As Integer
             Public HeaderText As String
             Public ColumnIndex As Integer
         End Structure
         Private Structure SupGridItem
             Public CellTop As Integer
-            Public CellWith As Integer
+            Public CellWidth As Integer
             Public CellText As String
             Public LineIndex As Integer
             Public ColumnIndex As Integer
@@ -42,8 +42,8 @@ Namespace EVRAFEN.Controls
             Dim SelMousePos As Point
             Dim PrevSel As Rectangle
             Public LeftPad As Integer
-            Public FirstItemToDisplay As Integer
-            Public LastItemToDisplay As Integer
+            Public FirstLineToDisplay As Integer
+            Public LastLineToDisplay As Integer
 
             Dim Icons() As grIcons
             Dim IcnIndex As Integer
@@ -55,9 +55,9 @@ Namespace EVRAFEN.Controls
             Dim yCor As Integer
             Dim Hgt As Integer
 
-            Dim i As Integer
+            Dim ItemCount As Integer
             Dim CurBrushInd As Integer
-            Dim ColumnIndex As Integer
+            Dim ColumnCount As Integer
             Dim LineIndex As Integer
 
             Public MainColor As Color
@@ -74,7 +74,7 @@ Namespace EVRAFEN.Controls
             ''' -1 means no line is selected.
             ''' </summary>
             Public SelectedLine As Integer = -1
-            Public PrevoiusWith As Integer
+            Public PreviousWidth As Integer
 
             Dim DragColumn As Boolean
             Dim PickedColumn As Integer
@@ -85,9 +85,9 @@ Namespace EVRAFEN.Controls
             Dim MyBitMap As System.Drawing.Bitmap
             Dim imAttr As System.Drawing.Imaging.ImageAttributes
 
-            Sub New(ByVal FirstItem As Integer, ByVal LastItem As Integer, ByVal LineHeight As Integer)
-                Me.FirstItemToDisplay = FirstItem
-                Me.LastItemToDisplay = LastItem
+            Sub New(ByVal FirstLine As Integer, ByVal LastLine As Integer, ByVal LineHeight As Integer)
+                Me.FirstLineToDisplay = FirstLine
+                Me.LastLineToDisplay = LastLine
                 Me.Hgt = LineHeight
                 Me.yCor = 0
                 Me.MainColor = Color.White
@@ -113,12 +113,12 @@ Namespace EVRAFEN.Controls
                 Me.Icons(Me.IcnIndex - 1).Icn = MyBitMap
                 Me.Icons(Me.IcnIndex - 1).imAttr = imAttr
             End Function
-            Public ReadOnly Property TableWith() As Integer
+            Public ReadOnly Property TableWidth() As Integer
                 Get
                     Dim j As Integer
                     Dim RetValue As Object
                     For j = 0 To UBound(Me.Column)
-                        RetValue = RetValue + Me.Column(j).ColumnWith
+                        RetValue = RetValue + Me.Column(j).ColumnWidth
                     Next
                     Return CInt(RetValue)
                 End Get
@@ -142,24 +142,24 @@ Namespace EVRAFEN.Controls
             ''' LineNum, decides where they are laid out.
             ''' </summary>
             Public Function AddItem(ByVal Value As String, ByVal ColumnNum As Integer, ByVal LineNum As Integer, ByVal IsIcon As Boolean)
-                Me.i = Me.i + 1
-                ReDim Preserve Me.Item(Me.i - 1)
-                Me.Item(Me.i - 1).LineIndex = LineNum
-                Me.Item(Me.i - 1).ColumnIndex = ColumnNum
-                Me.Item(Me.i - 1).CellText = Value
-                Me.Item(Me.i - 1).IconValue = IsIcon
+                Me.ItemCount = Me.ItemCount + 1
+                ReDim Preserve Me.Item(Me.ItemCount - 1)
+                Me.Item(Me.ItemCount - 1).LineIndex = LineNum
+                Me.Item(Me.ItemCount - 1).ColumnIndex = ColumnNum
+                Me.Item(Me.ItemCount - 1).CellText = Value
+                Me.Item(Me.ItemCount - 1).IconValue = IsIcon
             End Function
-            Public Function AddColumn(ByVal Title As String, ByVal WithValue As Integer)
-                Me.ColumnIndex = Me.ColumnIndex + 1
-                ReDim Preserve Me.Column(Me.ColumnIndex - 1)
-                Me.Column(Me.ColumnIndex - 1).ColumnWith = WithValue
-                Me.Column(Me.ColumnIndex - 1).HeaderText = Title
+            Public Function AddColumn(ByVal Title As String, ByVal WidthValue As Integer)
+                Me.ColumnCount = Me.ColumnCount + 1
+                ReDim Preserve Me.Column(Me.ColumnCount - 1)
+                Me.Column(Me.ColumnCount - 1).ColumnWidth = WidthValue
+                Me.Column(Me.ColumnCount - 1).HeaderText = Title
                 ' The left edge is the sum of all earlier widths. Widths 80 and 120 give lefts 0,
                 ' 80 and 200.
-                If (Me.ColumnIndex - 1) > 0 Then
-                    Me.Column(Me.ColumnIndex - 1).ColumnLeft = Me.Column(Me.ColumnIndex - 2).ColumnLeft + Me.Column(Me.ColumnIndex - 2).ColumnWith
+                If (Me.ColumnCount - 1) > 0 Then
+                    Me.Column(Me.ColumnCount - 1).ColumnLeft = Me.Column(Me.ColumnCount - 2).ColumnLeft + Me.Column(Me.ColumnCount - 2).ColumnWidth
                 Else
-                    Me.Column(Me.ColumnIndex - 1).ColumnLeft = 0
+                    Me.Column(Me.ColumnCount - 1).ColumnLeft = 0
                 End If
             End Function
             Public Function AddLine(ByVal LineIndex As Integer, ByVal DataIndex As Integer)
@@ -179,18 +179,18 @@ Namespace EVRAFEN.Controls
                 Dim LineBrush As New SolidBrush(Me.MainColor)
                 Dim AltLineBrush As New SolidBrush(Me.AltColor)
                 Dim CurBrush As SolidBrush = AltLineBrush
-                Dim AscLine As Integer
+                Dim TextLeft As Integer
                 Dim PaintedLin As Integer
-                Dim SelectionPen As New Pen(Color.Gray)
+                Dim BorderPen As New Pen(Color.Gray)
                 Dim TextBr As New SolidBrush(Me.TextColor)
                 Dim Hoffset As Integer = 0
 
                 Dim i As Integer
                 Dim j As Integer
-                Dim CurPos As Integer = 0
+                Dim Overflow As Integer = 0
                 Dim CurIndex As Integer = 0
                 Dim StartPos As Integer
-                Dim Itemwith As Integer
+                Dim ItemWidth As Integer
                 Dim l As Integer
                 Dim HdrBrush As New SolidBrush(Me.HeadersColor)
                 Dim HdrTextBrush As New SolidBrush(Me.HeadersTextColor)
@@ -206,7 +206,7 @@ Namespace EVRAFEN.Controls
                 ' paints as a plain silver area.
                 gr.FillRectangle(ErBrush, 0, 0, Me.Width, Me.Height)
                 ErBrush.Dispose()
-                If Me.i = 0 Then Return
+                If Me.ItemCount = 0 Then Return
                 If Me.DisplayHeaders = True Then
                     ' Header height is 17 pixels, so rows begin below it. Without headers they
                     ' begin at 0.
@@ -220,40 +220,40 @@ Namespace EVRAFEN.Controls
                         ' areas drift from what is painted.
                         If Me.Column(i).ColumnLeft = 0 Then
                             StartPos = Me.Column(i).ColumnLeft
-                            AscLine = Me.Column(i).ColumnLeft - Me.LeftPad
-                            Itemwith = Me.Column(i).ColumnWith - Me.LeftPad
-                            CurPos = StartPos - Itemwith
+                            TextLeft = Me.Column(i).ColumnLeft - Me.LeftPad
+                            ItemWidth = Me.Column(i).ColumnWidth - Me.LeftPad
+                            Overflow = StartPos - ItemWidth
                         Else
-                            ' A positive CurPos means LeftPad went past the first column's width.
+                            ' A positive Overflow means LeftPad went past the first column's width.
                             ' That overflow is taken off this column's width.
-                            If CurPos > 0 Then
-                                StartPos = StartPos + Itemwith
-                                AscLine = StartPos
-                                Itemwith = Me.Column(i).ColumnWith - CurPos
-                                CurPos = StartPos - Itemwith
+                            If Overflow > 0 Then
+                                StartPos = StartPos + ItemWidth
+                                TextLeft = StartPos
+                                ItemWidth = Me.Column(i).ColumnWidth - Overflow
+                                Overflow = StartPos - ItemWidth
                             Else
-                                StartPos = StartPos + Itemwith
-                                AscLine = StartPos
-                                Itemwith = Me.Column(i).ColumnWith
-                                CurPos = 0
+                                StartPos = StartPos + ItemWidth
+                                TextLeft = StartPos
+                                ItemWidth = Me.Column(i).ColumnWidth
+                                Overflow = 0
                             End If
                         End If
-                        Dim rTes As New Rectangle(StartPos, 0, Itemwith, 17)
+                        Dim rTes As New Rectangle(StartPos, 0, ItemWidth, 17)
                         Dim Tr As Rectangle = rTes
                         gr.FillRectangle(HdrBrush, Tr)
                         gr.DrawRectangle(HdrPen, Tr)
-                        gr.DrawString(Me.Column(i).HeaderText, HdrFont, HdrTextBrush, CSng(AscLine) + 3.0!, CSng(Tr.Top) + 2.0!)
+                        gr.DrawString(Me.Column(i).HeaderText, HdrFont, HdrTextBrush, CSng(TextLeft) + 3.0!, CSng(Tr.Top) + 2.0!)
                     Next
-                    CurPos = 0
+                    Overflow = 0
                 End If
-                ' The visible item range comes from the row-major layout. With FirstItemToDisplay
+                ' The visible item range comes from the row-major layout. With FirstLineToDisplay
                 ' 5 and 4 columns, drawing starts at item 20. The loop also stops at the end of
                 ' the item array.
-                Dim LastDrItem As Integer = Me.FirstItemToDisplay * (UBound(Me.Column) + 1)
-                Dim FirsDrItem As Integer = (Me.LastItemToDisplay - 1) * (UBound(Me.Column) + 1)
-                Me.CurBrushInd = (Me.FirstItemToDisplay + 1) Mod 2
+                Dim FirstDrawnItem As Integer = Me.FirstLineToDisplay * (UBound(Me.Column) + 1)
+                Dim LastDrawnItem As Integer = (Me.LastLineToDisplay - 1) * (UBound(Me.Column) + 1)
+                Me.CurBrushInd = (Me.FirstLineToDisplay + 1) Mod 2
 
-                For j = LastDrItem To FirsDrItem
+                For j = FirstDrawnItem To LastDrawnItem
                     If j > UBound(Me.Item) Then Exit For
                     ' Colour alternation flips each time the line index changes between
                     ' consecutive items, starting from the parity of the first displayed line, so
@@ -274,7 +274,7 @@ Namespace EVRAFEN.Controls
                     End If
                     ' Cells of the first displayed line stay at the top offset. Each later line
                     ' moves down by one line height when its first cell is reached.
-                    If Item(j).LineIndex <> Me.FirstItemToDisplay Then
+                    If Item(j).LineIndex <> Me.FirstLineToDisplay Then
                         If j <> 0 Then
                             If Me.Item(j).LineIndex <> Me.Item(j - 1).LineIndex Then
                                 PaintedLin = PaintedLin + Me.Hgt
@@ -283,46 +283,46 @@ Namespace EVRAFEN.Controls
                     End If
                     If Me.Column(Me.Item(j).ColumnIndex).ColumnLeft = 0 Then
                         StartPos = Me.Column(Me.Item(j).ColumnIndex).ColumnLeft
-                        AscLine = Me.Column(Me.Item(j).ColumnIndex).ColumnLeft - Me.LeftPad
-                        Itemwith = Me.Column(Me.Item(j).ColumnIndex).ColumnWith - Me.LeftPad
-                        CurPos = StartPos - Itemwith
+                        TextLeft = Me.Column(Me.Item(j).ColumnIndex).ColumnLeft - Me.LeftPad
+                        ItemWidth = Me.Column(Me.Item(j).ColumnIndex).ColumnWidth - Me.LeftPad
+                        Overflow = StartPos - ItemWidth
                     Else
-                        If CurPos > 0 Then
-                            StartPos = StartPos + Itemwith
-                            AscLine = StartPos
-                            Itemwith = Me.Column(Me.Item(j).ColumnIndex).ColumnWith - CurPos
-                            CurPos = StartPos - Itemwith
+                        If Overflow > 0 Then
+                            StartPos = StartPos + ItemWidth
+                            TextLeft = StartPos
+                            ItemWidth = Me.Column(Me.Item(j).ColumnIndex).ColumnWidth - Overflow
+                            Overflow = StartPos - ItemWidth
                         Else
-                            StartPos = StartPos + Itemwith
-                            AscLine = StartPos
-                            Itemwith = Me.Column(Me.Item(j).ColumnIndex).ColumnWith
-                            CurPos = 0
+                            StartPos = StartPos + ItemWidth
+                            TextLeft = StartPos
+                            ItemWidth = Me.Column(Me.Item(j).ColumnIndex).ColumnWidth
+                            Overflow = 0
                         End If
                     End If
-                    Dim r As New Rectangle(StartPos, PaintedLin, Itemwith, Me.Hgt)
+                    Dim r As New Rectangle(StartPos, PaintedLin, ItemWidth, Me.Hgt)
                     Dim r1 As Rectangle = r
                     ' For the selected line the fill is drawn after the border, so the selection
                     ' colour covers the grey cell border.
                     If Me.Item(j).LineIndex = Me.SelectedLine Then
-                        gr.DrawRectangle(SelectionPen, r1)
+                        gr.DrawRectangle(BorderPen, r1)
                         gr.FillRectangle(SelBr, r1)
                     Else
                         gr.FillRectangle(CurBrush, r1)
-                        gr.DrawRectangle(SelectionPen, r1)
+                        gr.DrawRectangle(BorderPen, r1)
                     End If
                     If Me.Item(j).IconValue = False Then
                         If Me.Item(j).LineIndex = Me.SelectedLine Then
-                            gr.DrawString(Me.Item(j).CellText, CellFont, SelTextBr, CSng(AscLine) + 3.0!, CSng(r1.Top) + 2.0!)
+                            gr.DrawString(Me.Item(j).CellText, CellFont, SelTextBr, CSng(TextLeft) + 3.0!, CSng(r1.Top) + 2.0!)
                         Else
-                            gr.DrawString(Me.Item(j).CellText, CellFont, TextBr, CSng(AscLine) + 3.0!, CSng(r1.Top) + 2.0!)
+                            gr.DrawString(Me.Item(j).CellText, CellFont, TextBr, CSng(TextLeft) + 3.0!, CSng(r1.Top) + 2.0!)
                         End If
                     Else
                         ' CellText of an icon cell is parsed with CInt as an index into Icons.
                         ' Every icon is drawn at the size of the most recently added bitmap.
-                        e.Graphics.DrawImage(Me.Icons(CInt(Me.Item(j).CellText)).Icn, New Rectangle(AscLine + 3, r1.Y, Me.MyBitMap.Width, Me.MyBitMap.Height), 0, 0, Me.MyBitMap.Width, MyBitMap.Height, GraphicsUnit.Pixel, Me.Icons(CInt(Me.Item(j).CellText)).imAttr)
+                        e.Graphics.DrawImage(Me.Icons(CInt(Me.Item(j).CellText)).Icn, New Rectangle(TextLeft + 3, r1.Y, Me.MyBitMap.Width, Me.MyBitMap.Height), 0, 0, Me.MyBitMap.Width, MyBitMap.Height, GraphicsUnit.Pixel, Me.Icons(CInt(Me.Item(j).CellText)).imAttr)
                     End If
                 Next
-                CurPos = 0
+                Overflow = 0
 
                 ' Drawn after the cells, a zero-height rectangle gives the line under the headers
                 ' at y 17 on top of the row content.
@@ -330,23 +330,23 @@ Namespace EVRAFEN.Controls
                     For l = 0 To UBound(Me.Column)
                         If Me.Column(l).ColumnLeft = 0 Then
                             StartPos = Me.Column(l).ColumnLeft
-                            AscLine = Me.Column(l).ColumnLeft - Me.LeftPad
-                            Itemwith = Me.Column(l).ColumnWith - Me.LeftPad
-                            CurPos = StartPos - Itemwith
+                            TextLeft = Me.Column(l).ColumnLeft - Me.LeftPad
+                            ItemWidth = Me.Column(l).ColumnWidth - Me.LeftPad
+                            Overflow = StartPos - ItemWidth
                         Else
-                            If CurPos > 0 Then
-                                StartPos = StartPos + Itemwith
-                                AscLine = StartPos
-                                Itemwith = Me.Column(l).ColumnWith - CurPos
-                                CurPos = StartPos - Itemwith
+                            If Overflow > 0 Then
+                                StartPos = StartPos + ItemWidth
+                                TextLeft = StartPos
+                                ItemWidth = Me.Column(l).ColumnWidth - Overflow
+                                Overflow = StartPos - ItemWidth
                             Else
-                                StartPos = StartPos + Itemwith
-                                AscLine = StartPos
-                                Itemwith = Me.Column(l).ColumnWith
-                                CurPos = 0
+                                StartPos = StartPos + ItemWidth
+                                TextLeft = StartPos
+                                ItemWidth = Me.Column(l).ColumnWidth
+                                Overflow = 0
                             End If
                         End If
-                        Dim rTes As New Rectangle(StartPos, 17, Itemwith, 0)
+                        Dim rTes As New Rectangle(StartPos, 17, ItemWidth, 0)
                         Dim Tr As Rectangle = rTes
                         gr.DrawRectangle(HdrPen, Tr)
                     Next
@@ -359,7 +359,7 @@ Namespace EVRAFEN.Controls
                 AltLineBrush.Dispose()
                 TextBr.Dispose()
                 CurBrush.Dispose()
-                SelectionPen.Dispose()
+                BorderPen.Dispose()
                 HdrBrush.Dispose()
                 HdrTextBrush.Dispose()
                 HdrPen.Dispose()
@@ -376,35 +376,35 @@ Namespace EVRAFEN.Controls
                 Try
                     Dim TtpPoint As New Point(e.X, e.Y)
                     Dim i As Integer
-                    Dim CurPos As Integer
+                    Dim Overflow As Integer
                     Dim i1 As Integer
                     Dim StartPos As Integer
                     Dim Tr As Rectangle
-                    Dim ItemWith As Integer
+                    Dim ItemWidth As Integer
 
                     If Me.DisplayHeaders = True Then
                         For i = 0 To UBound(Me.Column)
                             If Me.Column(i).ColumnLeft = 0 Then
                                 StartPos = Me.Column(i).ColumnLeft
                                 i1 = Me.Column(i).ColumnLeft - Me.LeftPad
-                                ItemWith = Me.Column(i).ColumnWith - Me.LeftPad
-                                CurPos = StartPos - ItemWith
+                                ItemWidth = Me.Column(i).ColumnWidth - Me.LeftPad
+                                Overflow = StartPos - ItemWidth
                             Else
-                                If CurPos > 0 Then
-                                    StartPos = StartPos + ItemWith
+                                If Overflow > 0 Then
+                                    StartPos = StartPos + ItemWidth
                                     i1 = StartPos
-                                    ItemWith = Me.Column(i).ColumnWith - CurPos
-                                    CurPos = StartPos - ItemWith
+                                    ItemWidth = Me.Column(i).ColumnWidth - Overflow
+                                    Overflow = StartPos - ItemWidth
                                 Else
-                                    StartPos = StartPos + ItemWith
+                                    StartPos = StartPos + ItemWidth
                                     i1 = StartPos
-                                    ItemWith = Me.Column(i).ColumnWith
-                                    CurPos = 0
+                                    ItemWidth = Me.Column(i).ColumnWidth
+                                    Overflow = 0
                                 End If
                             End If
                             ' The resize grip is a 6-pixel-wide strip, 15 pixels tall, centred on
                             ' the column's drawn right edge. The first matching column wins.
-                            Dim r As New Rectangle(StartPos + (ItemWith - 3), 0, 6, 15)
+                            Dim r As New Rectangle(StartPos + (ItemWidth - 3), 0, 6, 15)
                             Tr = r
                             If Tr.Contains(TtpPoint.X, TtpPoint.Y) Then
                                 Dim br As New SolidBrush(Color.Black)
@@ -435,11 +435,11 @@ Namespace EVRAFEN.Controls
                         Else
                             YCor = 0
                         End If
-                        Dim FirsDrItem As Integer = Me.FirstItemToDisplay * (UBound(Me.Column) + 1)
-                        Dim LastDrItem As Integer = (Me.LastItemToDisplay - 1) * (UBound(Me.Column) + 1)
-                        For i = FirsDrItem To LastDrItem
+                        Dim FirstDrawnItem As Integer = Me.FirstLineToDisplay * (UBound(Me.Column) + 1)
+                        Dim LastDrawnItem As Integer = (Me.LastLineToDisplay - 1) * (UBound(Me.Column) + 1)
+                        For i = FirstDrawnItem To LastDrawnItem
                             If i > UBound(Me.Item) Then Exit For
-                            If Me.Item(i).LineIndex <> Me.FirstItemToDisplay Then
+                            If Me.Item(i).LineIndex <> Me.FirstLineToDisplay Then
                                 If i <> 0 Then
                                     If Me.Item(i).LineIndex <> Me.Item(i - 1).LineIndex Then
                                         YCor = YCor + Me.Hgt
@@ -447,7 +447,7 @@ Namespace EVRAFEN.Controls
                                 End If
                             End If
                             Dim x As Integer = Me.Column(Item(i).ColumnIndex).ColumnLeft
-                            Dim w As Integer = Me.Column(Item(i).ColumnIndex).ColumnWith
+                            Dim w As Integer = Me.Column(Item(i).ColumnIndex).ColumnWidth
                             Dim y As Integer = YCor
                             Dim h As Integer = Me.Hgt
                             Dim r As New Rectangle(x, y, w, h)
@@ -456,7 +456,7 @@ Namespace EVRAFEN.Controls
                                 Me.SelectedLine = Me.Item(i).LineIndex
                                 Dim Width As Integer = 0
                                 For j = 0 To UBound(Me.Column)
-                                    Width += Me.Column(j).ColumnWith
+                                    Width += Me.Column(j).ColumnWidth
                                 Next
                                 Me.PrevSel = New Rectangle(0, y, Width, Me.Hgt)
                                 Me.Selection()
@@ -477,13 +477,13 @@ Namespace EVRAFEN.Controls
             ''' survives later repaints.
             ''' </summary>
             Private Sub Selection()
-                Dim LastDrItem As Integer = Me.SelectedLine * (UBound(Me.Column) + 1)
-                Dim FirsDrItem As Integer = Me.SelectedLine * (UBound(Me.Column) + 1) + UBound(Me.Column)
+                Dim FirstDrawnItem As Integer = Me.SelectedLine * (UBound(Me.Column) + 1)
+                Dim LastDrawnItem As Integer = Me.SelectedLine * (UBound(Me.Column) + 1) + UBound(Me.Column)
                 Dim Gr As Graphics = Me.CreateGraphics
-                Dim LeftPad As Integer
+                Dim Overflow As Integer
                 Dim StartPos As Integer
-                Dim AscLine As Integer
-                Dim Itemwith As Integer
+                Dim TextLeft As Integer
+                Dim ItemWidth As Integer
                 Dim SelBr As New SolidBrush(Me.SelColor)
                 Dim SelTextBr As New SolidBrush(Me.SelTextColor)
                 Dim CellFont As New Font("Tahoma", 8.25, FontStyle.Regular)
@@ -495,39 +495,37 @@ Namespace EVRAFEN.Controls
                 Else
                     YCor = 0
                 End If
-                For j = Me.FirstItemToDisplay To Me.SelectedLine
-                    If j <> Me.FirstItemToDisplay Then YCor = YCor + Me.Hgt
+                For j = Me.FirstLineToDisplay To Me.SelectedLine
+                    If j <> Me.FirstLineToDisplay Then YCor = YCor + Me.Hgt
                 Next
 
-                For j = LastDrItem To FirsDrItem
+                For j = FirstDrawnItem To LastDrawnItem
                     If j > UBound(Me.Item) Then Exit For
-                    ' Here the local LeftPad plays the role CurPos has in OnPaint. Me.LeftPad is
-                    ' still the scroll offset.
                     If Me.Column(Me.Item(j).ColumnIndex).ColumnLeft = 0 Then
                         StartPos = Me.Column(Me.Item(j).ColumnIndex).ColumnLeft
-                        AscLine = Me.Column(Me.Item(j).ColumnIndex).ColumnLeft - Me.LeftPad
-                        Itemwith = Me.Column(Me.Item(j).ColumnIndex).ColumnWith - Me.LeftPad
-                        LeftPad = StartPos - Itemwith
+                        TextLeft = Me.Column(Me.Item(j).ColumnIndex).ColumnLeft - Me.LeftPad
+                        ItemWidth = Me.Column(Me.Item(j).ColumnIndex).ColumnWidth - Me.LeftPad
+                        Overflow = StartPos - ItemWidth
                     Else
-                        If LeftPad > 0 Then
-                            StartPos = StartPos + Itemwith
-                            AscLine = StartPos
-                            Itemwith = Me.Column(Me.Item(j).ColumnIndex).ColumnWith - LeftPad
-                            LeftPad = StartPos - Itemwith
+                        If Overflow > 0 Then
+                            StartPos = StartPos + ItemWidth
+                            TextLeft = StartPos
+                            ItemWidth = Me.Column(Me.Item(j).ColumnIndex).ColumnWidth - Overflow
+                            Overflow = StartPos - ItemWidth
                         Else
-                            StartPos = StartPos + Itemwith
-                            AscLine = StartPos
-                            Itemwith = Me.Column(Me.Item(j).ColumnIndex).ColumnWith
-                            LeftPad = 0
+                            StartPos = StartPos + ItemWidth
+                            TextLeft = StartPos
+                            ItemWidth = Me.Column(Me.Item(j).ColumnIndex).ColumnWidth
+                            Overflow = 0
                         End If
                     End If
-                    Dim r As New Rectangle(StartPos, YCor, Itemwith, Me.Hgt)
+                    Dim r As New Rectangle(StartPos, YCor, ItemWidth, Me.Hgt)
                     Dim r1 As Rectangle = r
                     Gr.FillRectangle(SelBr, r1)
                     If Me.Item(j).IconValue = False Then
-                        Gr.DrawString(Me.Item(j).CellText, CellFont, SelTextBr, CSng(AscLine) + 3.0!, CSng(r1.Top) + 2.0!)
+                        Gr.DrawString(Me.Item(j).CellText, CellFont, SelTextBr, CSng(TextLeft) + 3.0!, CSng(r1.Top) + 2.0!)
                     Else
-                        Gr.DrawImage(Me.Icons(CInt(Me.Item(j).CellText)).Icn, New Rectangle(AscLine + 3, r1.Y, Me.MyBitMap.Width, Me.MyBitMap.Height), 0, 0, Me.MyBitMap.Width, Me.MyBitMap.Height, GraphicsUnit.Pixel, Me.Icons(CInt(Me.Item(j).CellText)).imAttr)
+                        Gr.DrawImage(Me.Icons(CInt(Me.Item(j).CellText)).Icn, New Rectangle(TextLeft + 3, r1.Y, Me.MyBitMap.Width, Me.MyBitMap.Height), 0, 0, Me.MyBitMap.Width, Me.MyBitMap.Height, GraphicsUnit.Pixel, Me.Icons(CInt(Me.Item(j).CellText)).imAttr)
                     End If
                 Next
                 SelBr.Dispose()
@@ -537,8 +535,8 @@ Namespace EVRAFEN.Controls
             End Sub
             Private Function SelClear(ByVal SelLine As Integer)
                 ' With no selection (-1) and a first visible line of 0 or more, nothing is
-                ' invalidated. The range check includes LastItemToDisplay.
-                If SelLine >= Me.FirstItemToDisplay AndAlso SelLine <= Me.LastItemToDisplay Then
+                ' invalidated. The range check includes LastLineToDisplay.
+                If SelLine >= Me.FirstLineToDisplay AndAlso SelLine <= Me.LastLineToDisplay Then
                     Dim j As Integer
                     Dim YCor As Integer
                     If Me.DisplayHeaders = True Then
@@ -546,17 +544,17 @@ Namespace EVRAFEN.Controls
                     Else
                         YCor = 0
                     End If
-                    For j = Me.FirstItemToDisplay To SelLine
-                        If j <> Me.FirstItemToDisplay Then YCor = YCor + Me.Hgt
+                    For j = Me.FirstLineToDisplay To SelLine
+                        If j <> Me.FirstLineToDisplay Then YCor = YCor + Me.Hgt
                     Next
 
 
-                    Dim LastDrItem As Integer = SelLine * (UBound(Me.Column) + 1)
-                    Dim FirsDrItem As Integer = SelLine * (UBound(Me.Column) + 1) + UBound(Me.Column)
-                    For j = LastDrItem To FirsDrItem
+                    Dim FirstDrawnItem As Integer = SelLine * (UBound(Me.Column) + 1)
+                    Dim LastDrawnItem As Integer = SelLine * (UBound(Me.Column) + 1) + UBound(Me.Column)
+                    For j = FirstDrawnItem To LastDrawnItem
                         If j <= UBound(Me.Item) Then
                             Dim x As Integer = Me.Column(Me.Item(j).ColumnIndex).ColumnLeft
-                            Dim w As Integer = Me.Column(Me.Item(j).ColumnIndex).ColumnWith
+                            Dim w As Integer = Me.Column(Me.Item(j).ColumnIndex).ColumnWidth
                             Dim y As Integer = YCor
                             Dim h As Integer = Me.Hgt
                             Dim r As New Rectangle(x, y, w, h)
@@ -583,29 +581,29 @@ Namespace EVRAFEN.Controls
             End Sub
             Private Sub MyGrid_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
                 Dim i As Integer
-                Dim TotWith As Integer = 1
+                Dim TotalWidth As Integer = 1
 
                 If Me.DragColumn = True Then
                     ' The new width is the distance from the column's on-screen left edge to the
                     ' release point. With ColumnLeft 80, LeftPad 30 and release at x 170, the
                     ' width becomes 170 - 50 = 120.
-                    Me.Column(Me.PickedColumn).ColumnWith = Me.DragLine - (Me.Column(Me.PickedColumn).ColumnLeft - Me.LeftPad)
+                    Me.Column(Me.PickedColumn).ColumnWidth = Me.DragLine - (Me.Column(Me.PickedColumn).ColumnLeft - Me.LeftPad)
                     ' Every column right of the resized one is shifted so that each ColumnLeft
                     ' stays the previous left plus the previous width.
                     For i = Me.PickedColumn + 1 To UBound(Me.Column)
-                        Me.Column(i).ColumnLeft = Me.Column(i - 1).ColumnLeft + Me.Column(i - 1).ColumnWith
+                        Me.Column(i).ColumnLeft = Me.Column(i - 1).ColumnLeft + Me.Column(i - 1).ColumnWidth
                     Next
                     Me.DragColumn = False
 
                     For i = 0 To UBound(Me.Column)
-                        TotWith = TotWith + Me.Column(i).ColumnWith
+                        TotalWidth = TotalWidth + Me.Column(i).ColumnWidth
                     Next
                     ' The control grows or shrinks to the table width plus 1 pixel, but never past
-                    ' PrevoiusWith, which the parent sets on resize.
-                    If TotWith <= Me.PrevoiusWith Then
-                        Me.Width = TotWith
+                    ' PreviousWidth, which the parent sets on resize.
+                    If TotalWidth <= Me.PreviousWidth Then
+                        Me.Width = TotalWidth
                     Else
-                        Me.Width = Me.PrevoiusWith
+                        Me.Width = Me.PreviousWidth
                     End If
                     Me.Invalidate(New Rectangle(0, 0, Me.Width, Me.Height))
                 End If
@@ -615,8 +613,8 @@ Namespace EVRAFEN.Controls
                     ' Counters are reset before the arrays are cleared. If an array is still
                     ' Nothing, Array.Clear throws and the catch ends the method, but the counters
                     ' are already zero.
-                    Me.ColumnIndex = 0
-                    Me.i = 0
+                    Me.ColumnCount = 0
+                    Me.ItemCount = 0
                     Me.LineIndex = 0
                     Me.Lines = 0
                     Me.yCor = 0
@@ -683,8 +681,8 @@ Namespace EVRAFEN.Controls
                 ' The view range is counted in lines. With scroll value 45 and line height 15, the
                 ' first line is 3. CInt rounds the quotient to the nearest integer, with halves
                 ' going to the even number.
-                Me.MyNewGrid.FirstItemToDisplay = CInt(Me.MyVScr.Value / Me.LineHgt)
-                Me.MyNewGrid.LastItemToDisplay = CInt((Me.Height + Me.MyVScr.Value) / Me.LineHgt)
+                Me.MyNewGrid.FirstLineToDisplay = CInt(Me.MyVScr.Value / Me.LineHgt)
+                Me.MyNewGrid.LastLineToDisplay = CInt((Me.Height + Me.MyVScr.Value) / Me.LineHgt)
                 Me.MyNewGrid.Invalidate()
 
             End Sub
@@ -697,8 +695,8 @@ Namespace EVRAFEN.Controls
             Public Function AddItem(ByVal Value As String, ByVal ColumnNum As Integer, ByVal LineNum As Integer, ByVal IsIcon As Boolean)
                 Me.MyNewGrid.AddItem(Value, ColumnNum, LineNum, IsIcon)
             End Function
-            Public Function AddColumn(ByVal Title As String, ByVal WithValue As Integer)
-                Me.MyNewGrid.AddColumn(Title, WithValue)
+            Public Function AddColumn(ByVal Title As String, ByVal WidthValue As Integer)
+                Me.MyNewGrid.AddColumn(Title, WidthValue)
             End Function
             Public Function AddLine(ByVal LineIndex As Integer, ByVal DataIndex As Integer)
                 Me.MyNewGrid.AddLine(LineIndex, DataIndex)
@@ -712,8 +710,8 @@ Namespace EVRAFEN.Controls
                 ' and bottom for the scroll bars.
                 Me.MyNewGrid.Bounds = New Rectangle(1, 1, Me.Width - 16, Me.Height - 16)
                 Me.MyNewGrid.Parent = Me
-                Me.MyNewGrid.LastItemToDisplay = CInt((Me.Height + Me.MyVScr.Value) / Me.LineHgt)
-                Me.MyNewGrid.PrevoiusWith = Me.MyNewGrid.Width
+                Me.MyNewGrid.LastLineToDisplay = CInt((Me.Height + Me.MyVScr.Value) / Me.LineHgt)
+                Me.MyNewGrid.PreviousWidth = Me.MyNewGrid.Width
                 Me.MyVScr.Bounds = New Rectangle(Me.Width - 15, 0, 15, Me.Height)
                 Me.MyVScr.Minimum = 0
                 ' This maximum only lasts until the next grid paint, when TableHeightResize
@@ -780,7 +778,7 @@ Namespace EVRAFEN.Controls
                 MyPen.Dispose()
             End Sub
             Private Sub MyNewGrid_ColumnResize() Handles MyNewGrid.ColumnResize
-                If Me.MyNewGrid.TableWith < (Me.Width - 14) Then
+                If Me.MyNewGrid.TableWidth < (Me.Width - 14) Then
                     ' The bar stays visible while the view is scrolled right, so it can still be
                     ' scrolled back even after the table fits.
                     If Me.MyNewGrid.LeftPad <= 0 Then
@@ -788,7 +786,7 @@ Namespace EVRAFEN.Controls
                         Me.MyNewGrid.Height = Me.Height - 2
                     End If
                 Else
-                    Me.MyHScr.Maximum = Me.MyNewGrid.TableWith
+                    Me.MyHScr.Maximum = Me.MyNewGrid.TableWidth
                     Me.MyHScr.Visible = True
                     Me.MyNewGrid.Height = Me.Height - 16
                 End If
@@ -805,8 +803,8 @@ Namespace EVRAFEN.Controls
             Public Function Clear()
                 Me.MyNewGrid.ClearAllData()
                 Me.MyNewGrid.Invalidate()
-                Me.MyNewGrid.LastItemToDisplay = CInt(Me.Height / Me.LineHgt)
-                Me.MyNewGrid.PrevoiusWith = Me.MyNewGrid.Width
+                Me.MyNewGrid.LastLineToDisplay = CInt(Me.Height / Me.LineHgt)
+                Me.MyNewGrid.PreviousWidth = Me.MyNewGrid.Width
                 ' Setting the value raises ValueChanged only if it changes, and that handler
                 ' recomputes the visible line range.
                 Me.MyVScr.Value = 0
