@@ -101,7 +101,7 @@ Namespace EVRAFEN.Controls
                 Me.SelTextColor = Color.Gold
                 Me.IcnIndex = 1
             End Sub
-            Public Function AddIcon(ByVal Image As Bitmap)
+            Public Sub AddIcon(ByVal Image As Bitmap)
                 Me.IcnIndex = Me.IcnIndex + 1
                 ' IcnIndex starts at 1, so the first added icon lands at index 1 and index 0 is
                 ' never filled. Icon cells must therefore use indexes from 1 upward.
@@ -112,15 +112,15 @@ Namespace EVRAFEN.Controls
                 imAttr.SetColorKey(MyBitMap.GetPixel(0, 0), MyBitMap.GetPixel(0, 0))
                 Me.Icons(Me.IcnIndex - 1).Icn = MyBitMap
                 Me.Icons(Me.IcnIndex - 1).imAttr = imAttr
-            End Function
+            End Sub
             Public ReadOnly Property TableWidth() As Integer
                 Get
                     Dim j As Integer
-                    Dim RetValue As Object
+                    Dim RetValue As Integer
                     For j = 0 To UBound(Me.Column)
                         RetValue = RetValue + Me.Column(j).ColumnWidth
                     Next
-                    Return CInt(RetValue)
+                    Return RetValue
                 End Get
             End Property
             ''' <summary>
@@ -134,22 +134,22 @@ Namespace EVRAFEN.Controls
             Default Public ReadOnly Property SelectedItemValue(ByVal iCol As Integer) As Object
                 Get
                     Dim ItemIndex As Integer = Me.SelectedLine * (UBound(Me.Column) + 1) + iCol
-                    Return Me.Item((ItemIndex)).CellText
+                    Return Me.Item(ItemIndex).CellText
                 End Get
             End Property
             ''' <summary>
             ''' Items are appended in call order. Their position in the array, not ColumnNum or
             ''' LineNum, decides where they are laid out.
             ''' </summary>
-            Public Function AddItem(ByVal Value As String, ByVal ColumnNum As Integer, ByVal LineNum As Integer, ByVal IsIcon As Boolean)
+            Public Sub AddItem(ByVal Value As String, ByVal ColumnNum As Integer, ByVal LineNum As Integer, ByVal IsIcon As Boolean)
                 Me.ItemCount = Me.ItemCount + 1
                 ReDim Preserve Me.Item(Me.ItemCount - 1)
                 Me.Item(Me.ItemCount - 1).LineIndex = LineNum
                 Me.Item(Me.ItemCount - 1).ColumnIndex = ColumnNum
                 Me.Item(Me.ItemCount - 1).CellText = Value
                 Me.Item(Me.ItemCount - 1).IconValue = IsIcon
-            End Function
-            Public Function AddColumn(ByVal Title As String, ByVal WidthValue As Integer)
+            End Sub
+            Public Sub AddColumn(ByVal Title As String, ByVal WidthValue As Integer)
                 Me.ColumnCount = Me.ColumnCount + 1
                 ReDim Preserve Me.Column(Me.ColumnCount - 1)
                 Me.Column(Me.ColumnCount - 1).ColumnWidth = WidthValue
@@ -161,8 +161,8 @@ Namespace EVRAFEN.Controls
                 Else
                     Me.Column(Me.ColumnCount - 1).ColumnLeft = 0
                 End If
-            End Function
-            Public Function AddLine(ByVal LineIndex As Integer, ByVal DataIndex As Integer)
+            End Sub
+            Public Sub AddLine(ByVal LineIndex As Integer, ByVal DataIndex As Integer)
                 ' LineTop always advances by 15 pixels, whatever line height the grid was built
                 ' with.
                 Me.yCor = Me.yCor + 15
@@ -174,7 +174,7 @@ Namespace EVRAFEN.Controls
                 Me.Line(LineIndex - 1).LineIndex = LineIndex
                 Me.Line(LineIndex - 1).LineTop = Me.yCor
                 Me.Line(LineIndex - 1).DataIndex = DataIndex
-            End Function
+            End Sub
             Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
                 Dim LineBrush As New SolidBrush(Me.MainColor)
                 Dim AltLineBrush As New SolidBrush(Me.AltColor)
@@ -183,12 +183,10 @@ Namespace EVRAFEN.Controls
                 Dim PaintedLin As Integer
                 Dim BorderPen As New Pen(Color.Gray)
                 Dim TextBr As New SolidBrush(Me.TextColor)
-                Dim Hoffset As Integer = 0
 
                 Dim i As Integer
                 Dim j As Integer
                 Dim Overflow As Integer = 0
-                Dim CurIndex As Integer = 0
                 Dim StartPos As Integer
                 Dim ItemWidth As Integer
                 Dim l As Integer
@@ -238,11 +236,10 @@ Namespace EVRAFEN.Controls
                                 Overflow = 0
                             End If
                         End If
-                        Dim rTes As New Rectangle(StartPos, 0, ItemWidth, 17)
-                        Dim Tr As Rectangle = rTes
-                        gr.FillRectangle(HdrBrush, Tr)
-                        gr.DrawRectangle(HdrPen, Tr)
-                        gr.DrawString(Me.Column(i).HeaderText, HdrFont, HdrTextBrush, CSng(TextLeft) + 3.0!, CSng(Tr.Top) + 2.0!)
+                        Dim Header As New Rectangle(StartPos, 0, ItemWidth, 17)
+                        gr.FillRectangle(HdrBrush, Header)
+                        gr.DrawRectangle(HdrPen, Header)
+                        gr.DrawString(Me.Column(i).HeaderText, HdrFont, HdrTextBrush, CSng(TextLeft) + 3.0!, CSng(Header.Top) + 2.0!)
                     Next
                     Overflow = 0
                 End If
@@ -299,27 +296,26 @@ Namespace EVRAFEN.Controls
                             Overflow = 0
                         End If
                     End If
-                    Dim r As New Rectangle(StartPos, PaintedLin, ItemWidth, Me.Hgt)
-                    Dim r1 As Rectangle = r
+                    Dim Cell As New Rectangle(StartPos, PaintedLin, ItemWidth, Me.Hgt)
                     ' For the selected line the fill is drawn after the border, so the selection
                     ' colour covers the grey cell border.
                     If Me.Item(j).LineIndex = Me.SelectedLine Then
-                        gr.DrawRectangle(BorderPen, r1)
-                        gr.FillRectangle(SelBr, r1)
+                        gr.DrawRectangle(BorderPen, Cell)
+                        gr.FillRectangle(SelBr, Cell)
                     Else
-                        gr.FillRectangle(CurBrush, r1)
-                        gr.DrawRectangle(BorderPen, r1)
+                        gr.FillRectangle(CurBrush, Cell)
+                        gr.DrawRectangle(BorderPen, Cell)
                     End If
                     If Me.Item(j).IconValue = False Then
                         If Me.Item(j).LineIndex = Me.SelectedLine Then
-                            gr.DrawString(Me.Item(j).CellText, CellFont, SelTextBr, CSng(TextLeft) + 3.0!, CSng(r1.Top) + 2.0!)
+                            gr.DrawString(Me.Item(j).CellText, CellFont, SelTextBr, CSng(TextLeft) + 3.0!, CSng(Cell.Top) + 2.0!)
                         Else
-                            gr.DrawString(Me.Item(j).CellText, CellFont, TextBr, CSng(TextLeft) + 3.0!, CSng(r1.Top) + 2.0!)
+                            gr.DrawString(Me.Item(j).CellText, CellFont, TextBr, CSng(TextLeft) + 3.0!, CSng(Cell.Top) + 2.0!)
                         End If
                     Else
                         ' CellText of an icon cell is parsed with CInt as an index into Icons.
                         ' Every icon is drawn at the size of the most recently added bitmap.
-                        e.Graphics.DrawImage(Me.Icons(CInt(Me.Item(j).CellText)).Icn, New Rectangle(TextLeft + 3, r1.Y, Me.MyBitMap.Width, Me.MyBitMap.Height), 0, 0, Me.MyBitMap.Width, MyBitMap.Height, GraphicsUnit.Pixel, Me.Icons(CInt(Me.Item(j).CellText)).imAttr)
+                        e.Graphics.DrawImage(Me.Icons(CInt(Me.Item(j).CellText)).Icn, New Rectangle(TextLeft + 3, Cell.Y, Me.MyBitMap.Width, Me.MyBitMap.Height), 0, 0, Me.MyBitMap.Width, MyBitMap.Height, GraphicsUnit.Pixel, Me.Icons(CInt(Me.Item(j).CellText)).imAttr)
                     End If
                 Next
                 Overflow = 0
@@ -346,9 +342,8 @@ Namespace EVRAFEN.Controls
                                 Overflow = 0
                             End If
                         End If
-                        Dim rTes As New Rectangle(StartPos, 17, ItemWidth, 0)
-                        Dim Tr As Rectangle = rTes
-                        gr.DrawRectangle(HdrPen, Tr)
+                        Dim Header As New Rectangle(StartPos, 17, ItemWidth, 0)
+                        gr.DrawRectangle(HdrPen, Header)
                     Next
                 End If
                 ' These events fire on every paint, so the parent resizes its scroll bars each
@@ -374,54 +369,47 @@ Namespace EVRAFEN.Controls
                 ' Any exception in this handler is swallowed and the click does nothing. An
                 ' example is UBound failing while no columns exist yet.
                 Try
-                    Dim TtpPoint As New Point(e.X, e.Y)
                     Dim i As Integer
                     Dim Overflow As Integer
-                    Dim i1 As Integer
                     Dim StartPos As Integer
-                    Dim Tr As Rectangle
                     Dim ItemWidth As Integer
 
                     If Me.DisplayHeaders = True Then
                         For i = 0 To UBound(Me.Column)
                             If Me.Column(i).ColumnLeft = 0 Then
                                 StartPos = Me.Column(i).ColumnLeft
-                                i1 = Me.Column(i).ColumnLeft - Me.LeftPad
                                 ItemWidth = Me.Column(i).ColumnWidth - Me.LeftPad
                                 Overflow = StartPos - ItemWidth
                             Else
                                 If Overflow > 0 Then
                                     StartPos = StartPos + ItemWidth
-                                    i1 = StartPos
                                     ItemWidth = Me.Column(i).ColumnWidth - Overflow
                                     Overflow = StartPos - ItemWidth
                                 Else
                                     StartPos = StartPos + ItemWidth
-                                    i1 = StartPos
                                     ItemWidth = Me.Column(i).ColumnWidth
                                     Overflow = 0
                                 End If
                             End If
                             ' The resize grip is a 6-pixel-wide strip, 15 pixels tall, centred on
                             ' the column's drawn right edge. The first matching column wins.
-                            Dim r As New Rectangle(StartPos + (ItemWidth - 3), 0, 6, 15)
-                            Tr = r
-                            If Tr.Contains(TtpPoint.X, TtpPoint.Y) Then
+                            Dim Grip As New Rectangle(StartPos + (ItemWidth - 3), 0, 6, 15)
+                            If Grip.Contains(e.X, e.Y) Then
                                 Dim br As New SolidBrush(Color.Black)
                                 ' The guide line is drawn straight onto the screen and is not
                                 ' kept. The next paint of that area removes it.
                                 Dim Guide As Graphics = Me.CreateGraphics
-                                Guide.FillRectangle(br, TtpPoint.X, 0, 2, Me.Height)
+                                Guide.FillRectangle(br, e.X, 0, 2, Me.Height)
                                 Guide.Dispose()
                                 br.Dispose()
-                                Me.DragLine = TtpPoint.X
+                                Me.DragLine = e.X
                                 Me.DragColumn = True
                                 Me.PickedColumn = i
                                 Exit For
                             End If
                         Next
                     End If
-                    Me.SelMousePos = TtpPoint
+                    Me.SelMousePos = e.Location
                     If Me.DragColumn = False Then
                         'Se ho premuto sulla linea allora è un click e rimuovo l'eventuale selezione precedente
                         SelClear(Me.SelectedLine)
@@ -446,23 +434,18 @@ Namespace EVRAFEN.Controls
                                     End If
                                 End If
                             End If
-                            Dim x As Integer = Me.Column(Item(i).ColumnIndex).ColumnLeft
-                            Dim w As Integer = Me.Column(Item(i).ColumnIndex).ColumnWidth
-                            Dim y As Integer = YCor
-                            Dim h As Integer = Me.Hgt
-                            Dim r As New Rectangle(x, y, w, h)
-                            Dim r1 As Rectangle = r
-                            If r1.Contains(Me.SelMousePos.X, Me.SelMousePos.Y) Then
+                            Dim Cell As New Rectangle(Me.Column(Item(i).ColumnIndex).ColumnLeft, YCor, Me.Column(Item(i).ColumnIndex).ColumnWidth, Me.Hgt)
+                            If Cell.Contains(Me.SelMousePos.X, Me.SelMousePos.Y) Then
                                 Me.SelectedLine = Me.Item(i).LineIndex
                                 Dim Width As Integer = 0
                                 For j = 0 To UBound(Me.Column)
                                     Width += Me.Column(j).ColumnWidth
                                 Next
-                                Me.PrevSel = New Rectangle(0, y, Width, Me.Hgt)
+                                Me.PrevSel = New Rectangle(0, YCor, Width, Me.Hgt)
                                 Me.Selection()
                                 ' LineClick is always reported as a single left click at the press
                                 ' point, whatever button was used.
-                                Dim Eargs As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, TtpPoint.X, TtpPoint.Y, 0)
+                                Dim Eargs As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, e.X, e.Y, 0)
                                 RaiseEvent LineClick(Eargs)
                                 Exit For
                             End If
@@ -519,13 +502,12 @@ Namespace EVRAFEN.Controls
                             Overflow = 0
                         End If
                     End If
-                    Dim r As New Rectangle(StartPos, YCor, ItemWidth, Me.Hgt)
-                    Dim r1 As Rectangle = r
-                    Gr.FillRectangle(SelBr, r1)
+                    Dim Cell As New Rectangle(StartPos, YCor, ItemWidth, Me.Hgt)
+                    Gr.FillRectangle(SelBr, Cell)
                     If Me.Item(j).IconValue = False Then
-                        Gr.DrawString(Me.Item(j).CellText, CellFont, SelTextBr, CSng(TextLeft) + 3.0!, CSng(r1.Top) + 2.0!)
+                        Gr.DrawString(Me.Item(j).CellText, CellFont, SelTextBr, CSng(TextLeft) + 3.0!, CSng(Cell.Top) + 2.0!)
                     Else
-                        Gr.DrawImage(Me.Icons(CInt(Me.Item(j).CellText)).Icn, New Rectangle(TextLeft + 3, r1.Y, Me.MyBitMap.Width, Me.MyBitMap.Height), 0, 0, Me.MyBitMap.Width, Me.MyBitMap.Height, GraphicsUnit.Pixel, Me.Icons(CInt(Me.Item(j).CellText)).imAttr)
+                        Gr.DrawImage(Me.Icons(CInt(Me.Item(j).CellText)).Icn, New Rectangle(TextLeft + 3, Cell.Y, Me.MyBitMap.Width, Me.MyBitMap.Height), 0, 0, Me.MyBitMap.Width, Me.MyBitMap.Height, GraphicsUnit.Pixel, Me.Icons(CInt(Me.Item(j).CellText)).imAttr)
                     End If
                 Next
                 SelBr.Dispose()
@@ -533,7 +515,7 @@ Namespace EVRAFEN.Controls
                 CellFont.Dispose()
                 Gr.Dispose()
             End Sub
-            Private Function SelClear(ByVal SelLine As Integer)
+            Private Sub SelClear(ByVal SelLine As Integer)
                 ' With no selection (-1) and a first visible line of 0 or more, nothing is
                 ' invalidated. The range check includes LastLineToDisplay.
                 If SelLine >= Me.FirstLineToDisplay AndAlso SelLine <= Me.LastLineToDisplay Then
@@ -553,28 +535,21 @@ Namespace EVRAFEN.Controls
                     Dim LastDrawnItem As Integer = SelLine * (UBound(Me.Column) + 1) + UBound(Me.Column)
                     For j = FirstDrawnItem To LastDrawnItem
                         If j <= UBound(Me.Item) Then
-                            Dim x As Integer = Me.Column(Me.Item(j).ColumnIndex).ColumnLeft
-                            Dim w As Integer = Me.Column(Me.Item(j).ColumnIndex).ColumnWidth
-                            Dim y As Integer = YCor
-                            Dim h As Integer = Me.Hgt
-                            Dim r As New Rectangle(x, y, w, h)
-                            Dim r1 As Rectangle = r
-                            Me.Invalidate(r1)
+                            Me.Invalidate(New Rectangle(Me.Column(Me.Item(j).ColumnIndex).ColumnLeft, YCor, Me.Column(Me.Item(j).ColumnIndex).ColumnWidth, Me.Hgt))
                         End If
                     Next
                 End If
-            End Function
+            End Sub
 
             Private Sub MyGrid_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
                 Dim ColumnBrush As New SolidBrush(Color.Black)
-                Dim TtpPoint As New Point(e.X, e.Y)
                 Dim gr As Graphics = Me.CreateGraphics
                 If Me.DragColumn = True Then
                     ' Invalidate only queues a repaint of the old guide strip. The new guide is
                     ' drawn at once.
                     Me.Invalidate(New Rectangle(Me.DragLine, 0, 2, Me.Height))
-                    gr.FillRectangle(ColumnBrush, TtpPoint.X, 0, 2, Me.Height)
-                    Me.DragLine = TtpPoint.X
+                    gr.FillRectangle(ColumnBrush, e.X, 0, 2, Me.Height)
+                    Me.DragLine = e.X
                 End If
                 ColumnBrush.Dispose()
                 gr.Dispose()
@@ -608,7 +583,7 @@ Namespace EVRAFEN.Controls
                     Me.Invalidate(New Rectangle(0, 0, Me.Width, Me.Height))
                 End If
             End Sub
-            Public Function ClearAllData()
+            Public Sub ClearAllData()
                 Try
                     ' Counters are reset before the arrays are cleared. If an array is still
                     ' Nothing, Array.Clear throws and the catch ends the method, but the counters
@@ -627,7 +602,7 @@ Namespace EVRAFEN.Controls
                 Catch ex As Exception
 
                 End Try
-            End Function
+            End Sub
 
         End Class
 
@@ -692,19 +667,19 @@ Namespace EVRAFEN.Controls
                 Me.MyNewGrid.Invalidate()
                 RaiseEvent hscr_Change()
             End Sub
-            Public Function AddItem(ByVal Value As String, ByVal ColumnNum As Integer, ByVal LineNum As Integer, ByVal IsIcon As Boolean)
+            Public Sub AddItem(ByVal Value As String, ByVal ColumnNum As Integer, ByVal LineNum As Integer, ByVal IsIcon As Boolean)
                 Me.MyNewGrid.AddItem(Value, ColumnNum, LineNum, IsIcon)
-            End Function
-            Public Function AddColumn(ByVal Title As String, ByVal WidthValue As Integer)
+            End Sub
+            Public Sub AddColumn(ByVal Title As String, ByVal WidthValue As Integer)
                 Me.MyNewGrid.AddColumn(Title, WidthValue)
-            End Function
-            Public Function AddLine(ByVal LineIndex As Integer, ByVal DataIndex As Integer)
+            End Sub
+            Public Sub AddLine(ByVal LineIndex As Integer, ByVal DataIndex As Integer)
                 Me.MyNewGrid.AddLine(LineIndex, DataIndex)
-            End Function
+            End Sub
 
-            Public Function AddIcon(ByVal Image As Bitmap)
+            Public Sub AddIcon(ByVal Image As Bitmap)
                 Me.MyNewGrid.AddIcon(Image)
-            End Function
+            End Sub
             Private Sub MySuperGrid_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Resize
                 ' The grid is inset by 1 pixel inside the border and leaves 15 pixels on the right
                 ' and bottom for the scroll bars.
@@ -800,7 +775,7 @@ Namespace EVRAFEN.Controls
 
                 End If
             End Sub
-            Public Function Clear()
+            Public Sub Clear()
                 Me.MyNewGrid.ClearAllData()
                 Me.MyNewGrid.Invalidate()
                 Me.MyNewGrid.LastLineToDisplay = CInt(Me.Height / Me.LineHgt)
@@ -808,7 +783,7 @@ Namespace EVRAFEN.Controls
                 ' Setting the value raises ValueChanged only if it changes, and that handler
                 ' recomputes the visible line range.
                 Me.MyVScr.Value = 0
-            End Function
+            End Sub
 
             Private Sub MyNewGrid_LineClick(ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyNewGrid.LineClick
                 ' Coordinates are moved out of grid space by adding the grid's offset and this
