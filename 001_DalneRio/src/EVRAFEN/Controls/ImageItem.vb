@@ -4,6 +4,6 @@ Namespace EVRAFEN.Controls
     ''' </summary>
     Friend Structure ImageItem
         Dim ID As Integer
-        Dim ImagePath As Bitmap
+        Dim Image As Bitmap
     End Structure
 End Namespace

@@ -3,7 +3,6 @@ Option Explicit On
 
 Imports System
 Imports System.Drawing
-Imports System.IO.Stream 
 Imports System.Drawing.Imaging
 Imports System.Windows.Forms
 
@@ -18,10 +17,10 @@ Public Class ImageSelect
 	'constants
 	Private Shared ItemsCollection(0) As ImageItem            'array containing the items
 	''' <summary>
-	''' Counts the items added; Add grows the array to index i, which leaves one spare slot past the
+	''' Counts the items added; Add grows the array to index ItemCount, which leaves one spare slot past the
 	''' last item.
 	''' </summary>
-	Private Shared i As Integer             'array-index
+	Private Shared ItemCount As Integer
 	Private Shared iSelectedIndex As Integer
 
 	'variables
@@ -60,7 +59,6 @@ Public Class ImageSelect
 		Dim brush As New SolidBrush(Color.Silver)   'for background-color
 		Dim brushtext As New SolidBrush(Color.Black) 	'for text-color
         Dim i As Integer, x As Integer, y As Integer
-        Dim destRect As Rectangle
 
 		'----------- the item is closed, show only a small button
 
@@ -74,7 +72,7 @@ Public Class ImageSelect
                 ' SelectedIndex holds an item ID, not an array position, so the match is by ID. The
                 ' spare slot is skipped, as in the opened grid; with no match no image is drawn.
                 If ItemsCollection(i).ID = Items.SelectedIndex Then
-                    iImage = ItemsCollection(i).ImagePath
+                    iImage = ItemsCollection(i).Image
                 End If
             Next
 
@@ -95,8 +93,7 @@ Public Class ImageSelect
                 imAttr.SetColorKey(iImage.GetPixel(0, 0), iImage.GetPixel(0, 0)) 'get transparent color
 
                 'finally, draw the image to the screen
-                Dim destrect1 As New Rectangle(2, 2, 16, 16) 'set new location for image
-                gr.DrawImage(iImage, destRect1, 0, 0, 16, 16, GraphicsUnit.Pixel, imAttr)
+                gr.DrawImage(iImage, New Rectangle(2, 2, 16, 16), 0, 0, 16, 16, GraphicsUnit.Pixel, imAttr)
                 imAttr.Dispose()
             End If
 
@@ -133,12 +130,11 @@ Public Class ImageSelect
             ' Stops at UBound - 1 to skip the spare slot Add leaves at the end.
             For i = 0 To UBound(ItemsCollection, 1) - 1
                 'Transparency
-                iImage = ItemsCollection(i).ImagePath
+                iImage = ItemsCollection(i).Image
                 imAttr = New ImageAttributes
                 imAttr.SetColorKey(iImage.GetPixel(0, 0), iImage.GetPixel(0, 0)) 'get transparent color
 
-                destRect = New System.Drawing.Rectangle(x, y, 15, 15)
-                gr.DrawImage(iImage, destRect, 0, 0, 15, 15, GraphicsUnit.Pixel, imAttr)
+                gr.DrawImage(iImage, New Rectangle(x, y, 15, 15), 0, 0, 15, 15, GraphicsUnit.Pixel, imAttr)
                 imAttr.Dispose()
 
                 ' break back to left column when past the last column
@@ -162,8 +158,6 @@ Public Class ImageSelect
 	Protected Overrides Sub OnMouseDown( _
 	ByVal e As System.Windows.Forms.MouseEventArgs)
 
-		Dim MousePointer As New Point(e.X, e.Y) 	'create the MousePointer from where the event is launched	
-		Dim grllct As System.Drawing.Rectangle     'we need 2 variables because of fillrectangle
 		Dim i As Integer                            'array-index
 		' Hit cells start at 1 and step by 21 like OnPaint, so cell i here is the cell where item
 		' i was drawn.
@@ -178,14 +172,13 @@ Public Class ImageSelect
 
         If Opened Then
             For i = 0 To UBound(ItemsCollection, 1) - 1
-                Dim grlct1 As New System.Drawing.Rectangle(x, y, 20, 20)
-                grllct = grlct1
-                If grllct.Contains(MousePointer.X, MousePointer.Y) Then
+                Dim Cell As New Rectangle(x, y, 20, 20)
+                If Cell.Contains(e.X, e.Y) Then
                     '1. If you move to an item, you are clicking on, draw a rectangle
-                    gr.FillRectangle(brush, grllct)
+                    gr.FillRectangle(brush, Cell)
 
                     'Get image and draw it on
-                    iImage = ItemsCollection(i).ImagePath 			'get image from the collection
+                    iImage = ItemsCollection(i).Image 			'get image from the collection
 
                     'Transperancy
                     imAttr = New ImageAttributes
@@ -239,12 +232,12 @@ Public Class ImageSelect
 
         '------------ adding a new item
         Public Shared Sub Add(ByVal Item As Item)
-            ' The count is raised first, so ReDim Preserve to index i leaves slot i - 1 for the
-            ' new item. After three adds the array holds indexes 0 to 3.
-            i += 1
-            ReDim Preserve ItemsCollection(i)
-            ItemsCollection(i - 1).ID = Item.ID
-            ItemsCollection(i - 1).ImagePath = Item.ImagePath
+            ' The count is raised first, so ReDim Preserve to index ItemCount leaves slot
+            ' ItemCount - 1 for the new item. After three adds the array holds indexes 0 to 3.
+            ItemCount += 1
+            ReDim Preserve ItemsCollection(ItemCount)
+            ItemsCollection(ItemCount - 1).ID = Item.ID
+            ItemsCollection(ItemCount - 1).Image = Item.Image
         End Sub
 
         '------------ get the SlectedIndex
@@ -262,7 +255,7 @@ Public Class ImageSelect
             Try
                 ' Resetting the count makes the next Add start again at slot 0, and the array keeps
                 ' only the spare slot, so nothing cleared is painted.
-                i = 0
+                ItemCount = 0
                 ReDim ItemsCollection(0)
             Catch ex As Exception
 
@@ -273,11 +266,11 @@ Public Class ImageSelect
     Public Class Item 		'this is my array of the collection
         'constants
         Private ItemID As Integer
-        Private ImagePathStr As Bitmap
+        Private ItemImage As Bitmap
 
-        Public Sub New(ByVal ID As Integer, ByVal ImagePath As Bitmap)
+        Public Sub New(ByVal ID As Integer, ByVal Image As Bitmap)
             Me.ItemID = ID
-            Me.ImagePathStr = ImagePath
+            Me.ItemImage = Image
 
         End Sub
 
@@ -290,12 +283,12 @@ Public Class ImageSelect
             End Set
         End Property
 
-        Public Property ImagePath() As Bitmap
+        Public Property Image() As Bitmap
             Get
-                Return ImagePathStr
+                Return ItemImage
             End Get
             Set(ByVal Value As Bitmap)
-                ImagePathStr = Value
+                ItemImage = Value
             End Set
         End Property
 
