@@ -3,43 +3,43 @@ Namespace EVRAFEN.Controls
         Inherits TextBox
 
         Private DecPart As Boolean
-        Private TrueValue As String
+        Private NewText As String
         Private fDec As Boolean
         Private sDec As Boolean
         Private DelKey As Boolean
-        Private AncText As String
+        Private AcceptedText As String
 
         Sub New()
             ' Keystroke handling expects Text to end in a point and two digits.
             Text = "0.00"
             DelKey = False
-            AncText = Text
+            AcceptedText = Text
         End Sub
 
         Protected Overrides Sub OnKeyPress(ByVal e As System.Windows.Forms.KeyPressEventArgs)
             ' Default insertion is suppressed; every change is written through Text below. A key
             ' that changes nothing, such as a point or comma, writes the current text back.
             e.Handled = True
-            TrueValue = Me.Text
+            NewText = Me.Text
 
             If IsNumeric(e.KeyChar) Then
                 If DecPart = False Then
                     ' Dropping the last three characters leaves the whole part, e.g. "12.00" and 5
                     ' give "125.00"; a lone "0" is replaced.
                     If Microsoft.VisualBasic.Left(Text, Len(Text) - 3) = "0" Then
-                        TrueValue = e.KeyChar & ".00"
+                        NewText = e.KeyChar & ".00"
                     Else
-                        TrueValue = Microsoft.VisualBasic.Left(Text, Len(Text) - 3) & e.KeyChar & ".00"
+                        NewText = Microsoft.VisualBasic.Left(Text, Len(Text) - 3) & e.KeyChar & ".00"
                     End If
                 Else
                     If fDec = False Then
                         ' The first decimal digit fills the tenths: "12.00" and 3 give "12.30".
-                        TrueValue = Microsoft.VisualBasic.Left(Text, Len(Text) - 3) & "." & e.KeyChar & "0"
+                        NewText = Microsoft.VisualBasic.Left(Text, Len(Text) - 3) & "." & e.KeyChar & "0"
                         fDec = True
 
                     Else
                         ' Later digits overwrite the hundredths: "12.30" and 4 give "12.34".
-                        TrueValue = Microsoft.VisualBasic.Left(Text, Len(Text) - 1) & e.KeyChar
+                        NewText = Microsoft.VisualBasic.Left(Text, Len(Text) - 1) & e.KeyChar
                     End If
                 End If
             Else
@@ -55,16 +55,16 @@ Namespace EVRAFEN.Controls
                     DecPart = False
                     fDec = False
                     sDec = False
-                    TrueValue = "0.00"
+                    NewText = "0.00"
                 Else
-                    TrueValue = Me.Text
+                    NewText = Me.Text
                 End If
             End If
 
-            Text = TrueValue
+            Text = NewText
             ' The snapshot is taken only after Text is set, so a restore in TextChanged during that
             ' assignment still sees the previous value.
-            AncText = Text
+            AcceptedText = Text
         End Sub
 
         Property DecimalPart() As Boolean
@@ -74,7 +74,7 @@ Namespace EVRAFEN.Controls
                 fDec = Value
             End Set
             Get
-                DecimalPart = DecPart
+                Return DecPart
             End Get
         End Property
 
@@ -90,10 +90,10 @@ Namespace EVRAFEN.Controls
 
         Private Sub NumericTextBox_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.TextChanged
             If DelKey = True Then
-                Text = AncText
+                Text = AcceptedText
             Else
                 ' Text set in code is what these keys then restore, not an older snapshot.
-                AncText = Text
+                AcceptedText = Text
             End If
         End Sub
 
