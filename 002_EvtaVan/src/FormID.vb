@@ -1,5 +1,5 @@
 ''' <summary>
-''' The views of FrmMain, by their index in Manage (Create_FormManaging, FrmMain.16.VB).
+''' The views of FrmMain, by their index in Manage (Create_FormManaging, FrmMain.Navigation.vb).
 ''' </summary>
 Friend Enum FormID
     Transaction_Types = 0
