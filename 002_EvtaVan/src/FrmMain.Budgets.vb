@@ -201,7 +201,7 @@ Partial Public Class FrmMain
 #Region " Context Menu "
 
     Private Sub OpenEditBudget(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        OpenForm(11, False)
+        OpenForm(FormID.Edit_Budget, False)
         ' It is taken from the line the user clicked, so the edited budget is re-marked when the
         ' grid reloads.
         SelBudLine = BudGrid.LineDataIndex
@@ -218,7 +218,7 @@ Partial Public Class FrmMain
     Private Sub OpenNewBudget(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' Zero matches no BudID, so a new budget starts with no grid line marked.
         SelBudLine = 0
-        OpenForm(10, False)
+        OpenForm(FormID.Add_Budget, False)
         BudTxt.Text = ""
 
         DalneRio.EVRAFEN.Controls.ImageSelect.Items.SelectedIndex = 1
@@ -388,16 +388,16 @@ Partial Public Class FrmMain
 
                 ' The caller's form is opened and its budget list refilled before the saved field
                 ' values are put back. Otherwise the reload would overwrite them.
-                OpenForm(InCallFormData2.CollingFormID, False) 'postavlja formu koja je zvala sama tu ovu iz koje si stisko cancel
+                OpenForm(InCallFormData2.CallingFormID, False) 'postavlja formu koja je zvala sama tu ovu iz koje si stisko cancel
                 Populate_BudCmb()
 
-                If InCallFormData2.CollingFormID = 1 Or InCallFormData2.CollingFormID = 2 Then 'dohvatit parametre forme iz spremljenog objekta
+                If InCallFormData2.CallingFormID = FormID.Add_Transaction Or InCallFormData2.CallingFormID = FormID.Edit_Transaction Then 'dohvatit parametre forme iz spremljenog objekta
                     MyTxt1.Text = InCallFormData2.FieldOne
                     TypeCmb.SelectedIndex = InCallFormData2.ComboOne
-                    If InCallFormData2.CollingFormID = 2 Then
+                    If InCallFormData2.CallingFormID = FormID.Edit_Transaction Then
                         TypeCmb.Enabled = False
                     End If
-                ElseIf InCallFormData2.CollingFormID = 4 Or InCallFormData2.CollingFormID = 5 Then
+                ElseIf InCallFormData2.CallingFormID = FormID.pJF_AddEntry Or InCallFormData2.CallingFormID = FormID.pJF_EditEntry Then
                     SumTxt.Text = InCallFormData2.FieldTwo
                     pickStAR.Value = InCallFormData2.FieldDte
                     If InCallFormData2.ComboOne = 1 Then
@@ -410,19 +410,19 @@ Partial Public Class FrmMain
                 End If
             Else 'levait inCall = false
                 inCall = False
-                OpenForm(InCallFormData.CollingFormID, False)
+                OpenForm(InCallFormData.CallingFormID, False)
                 Populate_BudCmb()
 
 
                 'podesit ga tako da showa podatke na kojima si radio i rikvestao da se radi kategorija
-                If InCallFormData.CollingFormID = 1 Or InCallFormData.CollingFormID = 2 Then 'dohvatit parametre forme iz spremljenog objekta
+                If InCallFormData.CallingFormID = FormID.Add_Transaction Or InCallFormData.CallingFormID = FormID.Edit_Transaction Then 'dohvatit parametre forme iz spremljenog objekta
                     MyTxt1.Text = InCallFormData.FieldOne
                     TypeCmb.SelectedIndex = InCallFormData.ComboOne
-                    If InCallFormData.CollingFormID = 2 Then
+                    If InCallFormData.CallingFormID = FormID.Edit_Transaction Then
                         TypeCmb.Enabled = False
                     End If
 
-                ElseIf InCallFormData.CollingFormID = 4 Or InCallFormData.CollingFormID = 5 Then
+                ElseIf InCallFormData.CallingFormID = FormID.pJF_AddEntry Or InCallFormData.CallingFormID = FormID.pJF_EditEntry Then
                     SumTxt.Text = InCallFormData.FieldTwo
                     pickStAR.Value = InCallFormData.FieldDte
                     If InCallFormData.ComboOne = 1 Then
@@ -497,22 +497,22 @@ Partial Public Class FrmMain
 
                     inCall2 = False
 
-                    OpenForm(InCallFormData2.CollingFormID, False)
+                    OpenForm(InCallFormData2.CallingFormID, False)
                     Populate_BudCmb()
                     ' This must follow Populate_BudCmb, because refilling the combo resets its
                     ' selection.
                     PointToBudget(BudJustEntered) 'oznaci novostvoreni budzet
 
                     'dohvatit parametre forme iz spremljenog objekta
-                    If InCallFormData2.CollingFormID = 1 Or InCallFormData2.CollingFormID = 2 Then
+                    If InCallFormData2.CallingFormID = FormID.Add_Transaction Or InCallFormData2.CallingFormID = FormID.Edit_Transaction Then
                         MyTxt1.Text = InCallFormData2.FieldOne
                         TypeCmb.SelectedIndex = InCallFormData2.ComboOne
-                        If InCallFormData2.CollingFormID = 2 Then
+                        If InCallFormData2.CallingFormID = FormID.Edit_Transaction Then
                             TypeCmb.Enabled = False
                         End If
 
                     Else
-                        If InCallFormData2.CollingFormID = 4 Or InCallFormData2.CollingFormID = 5 Then
+                        If InCallFormData2.CallingFormID = FormID.pJF_AddEntry Or InCallFormData2.CallingFormID = FormID.pJF_EditEntry Then
                             SumTxt.Text = InCallFormData2.FieldTwo
                             pickStAR.Value = InCallFormData2.FieldDte
                         End If
@@ -522,20 +522,20 @@ Partial Public Class FrmMain
 
                     inCall = False
 
-                    OpenForm(InCallFormData.CollingFormID, False)
+                    OpenForm(InCallFormData.CallingFormID, False)
                     Populate_BudCmb()
                     PointToBudget(BudJustEntered) 'oznaci novostvoreni budzet
 
                     'dohvatit parametre forme iz spremljenog objekta
-                    If InCallFormData.CollingFormID = 1 Or InCallFormData.CollingFormID = 2 Then
+                    If InCallFormData.CallingFormID = FormID.Add_Transaction Or InCallFormData.CallingFormID = FormID.Edit_Transaction Then
                         MyTxt1.Text = InCallFormData.FieldOne
                         TypeCmb.SelectedIndex = InCallFormData.ComboOne
-                        If InCallFormData.CollingFormID = 2 Then
+                        If InCallFormData.CallingFormID = FormID.Edit_Transaction Then
                             TypeCmb.Enabled = False
                         End If
 
                     Else
-                        If InCallFormData.CollingFormID = 4 Or InCallFormData.CollingFormID = 5 Then
+                        If InCallFormData.CallingFormID = FormID.pJF_AddEntry Or InCallFormData.CallingFormID = FormID.pJF_EditEntry Then
                             SumTxt.Text = InCallFormData.FieldTwo
                             pickStAR.Value = InCallFormData.FieldDte
                             NegPos.Checked = (InCallFormData.ComboOne = 1)

@@ -18,10 +18,10 @@ Partial Public Class FrmMain
 
         ' Only the journal view is reloaded here. Other views keep their current contents until
         ' they are loaded again; the register's caption is kept for its next opening.
-        Manage(3).FormLabelText = GetControlText("FrmMain", "FormLabelJFmonth", CurrentLang)
+        Manage(FormID.Register).FormLabelText = GetControlText("FrmMain", "FormLabelJFmonth", CurrentLang)
         If FormActive = "Journal_Fact" Then
             Journal_Fact_Load(AccountSelected, SortJFstr)
-            FormLabel.Text = Manage(3).FormLabelText
+            FormLabel.Text = Manage(FormID.Register).FormLabelText
         End If
 
         Cursor.Current = Cursors.Default

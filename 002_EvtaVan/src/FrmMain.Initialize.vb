@@ -329,10 +329,10 @@ Partial Public Class FrmMain
         DetermineDisplayPeriod()
         ' Only the Journal_Fact view is reloaded and relabelled here. Other views keep their
         ' current contents; the register's caption is kept for its next opening.
-        Manage(3).FormLabelText = GetControlText("FrmMain", "FormLabelJFall", CurrentLang)
+        Manage(FormID.Register).FormLabelText = GetControlText("FrmMain", "FormLabelJFall", CurrentLang)
         If FormActive = "Journal_Fact" Then
             Journal_Fact_Load(AccountSelected, SortJFstr)
-            FormLabel.Text = Manage(3).FormLabelText
+            FormLabel.Text = Manage(FormID.Register).FormLabelText
         End If
         Cursor.Current = System.Windows.Forms.Cursors.Default
     End Sub
@@ -345,10 +345,10 @@ Partial Public Class FrmMain
         DetermineDisplayPeriod()
         ' The label is set after the reload, so it changes only once loading returns without an
         ' error.
-        Manage(3).FormLabelText = GetControlText("FrmMain", "FormLabelJFyear", CurrentLang)
+        Manage(FormID.Register).FormLabelText = GetControlText("FrmMain", "FormLabelJFyear", CurrentLang)
         If FormActive = "Journal_Fact" Then
             Journal_Fact_Load(AccountSelected, SortJFstr)
-            FormLabel.Text = Manage(3).FormLabelText
+            FormLabel.Text = Manage(FormID.Register).FormLabelText
         End If
         Cursor.Current = System.Windows.Forms.Cursors.Default
     End Sub

@@ -17,14 +17,14 @@ Partial Public Class FrmMain
 #Region " Déclaration des variables "
 
     Private Class InCallFormDataTemplate
-        Public CollingFormID As Integer
+        Public CallingFormID As Integer
         Public FieldOne As String
         Public FieldDte As Date
         Public FieldTwo As String
         Public ComboOne As Integer
         Public ComboTwo As Integer
         Sub New()
-            CollingFormID = 0
+            CallingFormID = 0
             FieldOne = ""
             FieldTwo = ""
             ComboOne = 0
@@ -35,7 +35,7 @@ Partial Public Class FrmMain
         ''' also leaves FieldDte at the default Date.
         ''' </summary>
         Function Clear()
-            Me.CollingFormID = 0
+            Me.CallingFormID = 0
             Me.FieldOne = ""
             Me.FieldTwo = ""
             Me.ComboOne = 0
@@ -91,7 +91,7 @@ Partial Public Class FrmMain
     Private Sub MenuItem9_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem9.Click
         ShowTransactions = True
         If Me.FormActive <> "RP_Budgets" Then
-            Me.OpenForm(13, True)
+            Me.OpenForm(FormID.RP_Budgets, True)
         Else
             Me.BtnBudRefresh_Click()
         End If
@@ -249,11 +249,11 @@ Partial Public Class FrmMain
             Case "Transaction_Types"
                 OpenNewTransactionType(B, E2)
             Case "Journal_Fact"
-                ' An AccountSelected of 0 means no account is chosen. The user is offered form 7
+                ' An AccountSelected of 0 means no account is chosen. The user is offered the new account form
                 ' instead of a new transaction.
                 If AccountSelected = 0 Then
                     If MessageBox.Show(GetControlText("FrmMain", "MsgNoSelAcc", CurrentLang), "Money Expert", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = DialogResult.Yes Then
-                        Me.OpenForm(7, True)
+                        Me.OpenForm(FormID.Add_Account, True)
                     End If
                 Else
                     OpenNewTransaction(B, E2)

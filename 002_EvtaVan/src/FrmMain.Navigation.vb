@@ -284,7 +284,7 @@ Partial Public Class FrmMain
 
 
                     'Account menu
-                    If x = 3 Or x = 12 Then
+                    If x = FormID.Register Or x = FormID.Account_1_1 Then
                         Dim MnAccExits As Boolean
                         Dim menu As MenuItem
                         For Each menu In MyMenu.MenuItems
@@ -451,28 +451,28 @@ Partial Public Class FrmMain
 #Region "ButtonManagement"
 
     Private Sub TrBtn_Click() Handles TrBtn.Click
-        Call OpenForm(0, True)
+        Call OpenForm(FormID.Transaction_Types, True)
 
     End Sub
     Private Sub JfBtn_Click() Handles JfBtn.Click
-        Call OpenForm(3, True)
+        Call OpenForm(FormID.Register, True)
     End Sub
     Private Sub AccBtn_Click() Handles AccBtn.Click
-        Call OpenForm(6, True)
+        Call OpenForm(FormID.Accounts, True)
     End Sub
     Private Sub BudBtn_Click() Handles BudBtn.Click
-        Call OpenForm(9, True)
+        Call OpenForm(FormID.Budgets, True)
     End Sub
 
     Private Sub Acc1Btn_Click() Handles Acc1Btn.Click
-        Call OpenForm(12, True)
+        Call OpenForm(FormID.Account_1_1, True)
     End Sub
     Private Sub BudRepBtn_Click() Handles BudRepBtn.Click
         Me.CatRevMenu.Show(New Control, New Point(BudRepBtn.Left, NavPan.Top - 27))
     End Sub
 
     Private Sub ABRepBtn_Click() Handles ABRepBtn.Click
-        Call OpenForm(14, True)
+        Call OpenForm(FormID.Account_Balances, True)
     End Sub
 
 #End Region
@@ -481,12 +481,12 @@ Partial Public Class FrmMain
 
 #Region "StartupData"
     Private Function DetermineStartup() As Integer
-        Dim Startup As Integer = 3
+        Dim Startup As Integer = FormID.Register
         Try
             Dim RegKey As OpenNETCF.Win32.RegistryKey
             RegKey = OpenNETCF.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\EVRAFEN\EvtaVan", True)
             If RegKey.GetValue("Startup") = Nothing Then
-                Startup = 3
+                Startup = FormID.Register
                 Exit Try
             Else
                 Startup = CInt(RegKey.GetValue("Startup"))
@@ -495,27 +495,27 @@ Partial Public Class FrmMain
             RegKey.Dispose()
 
         Catch ex As Exception
-            Startup = 3
+            Startup = FormID.Register
         End Try
 
         Select Case Startup
 
-            Case 0
+            Case FormID.Transaction_Types
                 TransTpesStp.Checked = True
                 RegisterStp.Checked = False
                 AccountsStp.Checked = False
                 CategoriesStp.Checked = False
-            Case 3
+            Case FormID.Register
                 RegisterStp.Checked = True
                 TransTpesStp.Checked = False
                 AccountsStp.Checked = False
                 CategoriesStp.Checked = False
-            Case 6
+            Case FormID.Accounts
                 AccountsStp.Checked = True
                 RegisterStp.Checked = False
                 TransTpesStp.Checked = False
                 CategoriesStp.Checked = False
-            Case 9
+            Case FormID.Budgets
                 CategoriesStp.Checked = True
                 AccountsStp.Checked = False
                 RegisterStp.Checked = False
@@ -540,22 +540,22 @@ Partial Public Class FrmMain
     End Function
 
     Private Sub RegisterStp_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles RegisterStp.Click
-        Call WriteStartup(3)
+        Call WriteStartup(FormID.Register)
         Call DetermineStartup()
     End Sub
 
     Private Sub TransTpesStp_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TransTpesStp.Click
-        Call WriteStartup(0)
+        Call WriteStartup(FormID.Transaction_Types)
         Call DetermineStartup()
     End Sub
 
     Private Sub AccountsStp_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles AccountsStp.Click
-        Call WriteStartup(6)
+        Call WriteStartup(FormID.Accounts)
         Call DetermineStartup()
     End Sub
 
     Private Sub CategoriesStp_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CategoriesStp.Click
-        Call WriteStartup(9)
+        Call WriteStartup(FormID.Budgets)
         Call DetermineStartup()
     End Sub
 
@@ -563,32 +563,32 @@ Partial Public Class FrmMain
 
 #Region "Menu"
     Private Sub MenuItem5_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem5.Click
-        Call OpenForm(9, True)
+        Call OpenForm(FormID.Budgets, True)
     End Sub
     Private Sub MenuItem15_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem15.Click
-        Call OpenForm(6, True)
+        Call OpenForm(FormID.Accounts, True)
     End Sub
 
     Private Sub MenuItem16_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem16.Click
-        Call OpenForm(0, True)
+        Call OpenForm(FormID.Transaction_Types, True)
     End Sub
 
     Private Sub MenuItem17_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem17.Click
-        Call OpenForm(3, True)
+        Call OpenForm(FormID.Register, True)
     End Sub
 
     Private Sub MenuItem20_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem20.Click
-        Call OpenForm(12, True)
+        Call OpenForm(FormID.Account_1_1, True)
     End Sub
 
     Private Sub MenuItem21_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem21.Click
-        Call OpenForm(14, True)
+        Call OpenForm(FormID.Account_Balances, True)
     End Sub
 
     Private Sub CatRevAcc_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CatRevAcc.Click
         ShowTransactions = False
         If FormActive <> "RP_Budgets" Then
-            Call OpenForm(13, True)
+            Call OpenForm(FormID.RP_Budgets, True)
         Else
             Call BtnBudRefresh_Click()
         End If
@@ -597,7 +597,7 @@ Partial Public Class FrmMain
     Private Sub CatRevTr_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CatRevTr.Click
         ShowTransactions = True
         If FormActive <> "RP_Budgets" Then
-            Call OpenForm(13, True)
+            Call OpenForm(FormID.RP_Budgets, True)
         Else
             Call BtnBudRefresh_Click()
         End If
@@ -606,7 +606,7 @@ Partial Public Class FrmMain
     Private Sub MenuItem6_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem6.Click
         ShowTransactions = False
         If FormActive <> "RP_Budgets" Then
-            Call OpenForm(13, True)
+            Call OpenForm(FormID.RP_Budgets, True)
         Else
             Call BtnBudRefresh_Click()
         End If

@@ -377,7 +377,7 @@ Partial Public Class FrmMain
     ''' </summary>
     Private Sub OpenNewTransaction(ByVal sender As Object, ByVal e As System.EventArgs)
         SelLine = 0
-        OpenForm(4, False)
+        OpenForm(FormID.pJF_AddEntry, False)
 
         SumTxt.DecimalPart = False
         SumTxt.Text = "0.00"

@@ -259,9 +259,9 @@ Partial Public Class FrmMain
         InCallFormData = New InCallFormDataTemplate
         ' Save Data from opening Form. to be able to get them on return
         For i As Integer = 0 To UBound(Manage) - 1
-            ' If no entry matches FormActive, CollingFormID keeps its default value.
+            ' If no entry matches FormActive, CallingFormID keeps its default value.
             If Manage(i).FormName = FormActive Then
-                InCallFormData.CollingFormID = Manage(i).Index
+                InCallFormData.CallingFormID = Manage(i).Index
                 Exit For
             End If
         Next
@@ -270,7 +270,7 @@ Partial Public Class FrmMain
         If NegPos.Checked Then InCallFormData.ComboOne = 1 Else InCallFormData.ComboOne = 0
         SelBudLine = 0
         '--------------------------------------------------------------------------------
-        Call OpenForm(10, False)
+        Call OpenForm(FormID.Add_Budget, False)
         '--------------------------------------------------------------------------------
         BudTxt.Text = ""
         DalneRio.EVRAFEN.Controls.ImageSelect.Items.SelectedIndex = 1
@@ -288,7 +288,7 @@ Partial Public Class FrmMain
         ' Save Data from opening Form. to be able to get them on return
         For i As Integer = 0 To UBound(Manage) - 1
             If Manage(i).FormName = FormActive Then
-                InCallFormData.CollingFormID = Manage(i).Index
+                InCallFormData.CallingFormID = Manage(i).Index
                 Exit For
             End If
         Next
@@ -299,7 +299,7 @@ Partial Public Class FrmMain
         If NegPos.Checked Then InCallFormData.ComboOne = 1 Else InCallFormData.ComboOne = 0
         SelTrLine = 0
         '--------------------------------------------------------------------------------
-        Call OpenForm(1, False)
+        Call OpenForm(FormID.Add_Transaction, False)
         '--------------------------------------------------------------------------------
         MyTxt1.Text = ""
         BudCmb.SelectedIndex = InCallFormData.ComboTwo
@@ -403,7 +403,7 @@ Partial Public Class FrmMain
                 ' neither is a ListItem.
                 MJF.Trans = -1
             End Try
-            ' Leaving here skips the refresh and OpenForm(3) at the end. The Finally block still
+            ' Leaving here skips the refresh and OpenForm(FormID.Register) at the end. The Finally block still
             ' closes the connection.
             If MJF.isError Then Exit Sub
             If Not TransferON Then
@@ -488,7 +488,7 @@ Partial Public Class FrmMain
         ' not the insert succeeded.
         Call Register_Clear()
         Call Fill_Register()
-        Call OpenForm(3, True)
+        Call OpenForm(FormID.Register, True)
     End Sub
 
 

@@ -157,7 +157,7 @@ Partial Public Class FrmMain
             Journal_Fact_Load(AccountSelected, SortJFstr)
             Cursor.Current = Cursors.Default
         Else
-            OpenForm(5, False)
+            OpenForm(FormID.pJF_EditEntry, False)
             Dim EditSum As NumberTxt = NumberToNumbTxtBox(CDec(JFGrid.SelectedItemValue(3)))
             SumTxt.Text = EditSum.Value
             ' Pos is set as JF_EditRecord reads it back: for TransType 1 it keeps the sum's sign,

@@ -97,7 +97,7 @@ Partial Public Class FrmMain
         ' and restores the fields it saved.
         If inCall = True Then
             inCall = False
-            OpenForm(Me.InCallFormData.CollingFormID, False)
+            OpenForm(Me.InCallFormData.CallingFormID, False)
             'Return data to the string input
             BudCmb.SelectedIndex = -1
             Populate_BudCmb()
@@ -114,7 +114,7 @@ Partial Public Class FrmMain
                 NegPos.Text = "Neg"
             End If
         Else
-            OpenForm(0, True)
+            OpenForm(FormID.Transaction_Types, True)
         End If
 
     End Sub
@@ -171,7 +171,7 @@ Partial Public Class FrmMain
                 'Return data to the string input
                 Me.InCallFormData.ComboTwo = BudCmb.SelectedIndex
 
-                OpenForm(Me.InCallFormData.CollingFormID, False)
+                OpenForm(Me.InCallFormData.CallingFormID, False)
 
                 PopulateLocalBudCmb()
 
@@ -184,7 +184,7 @@ Partial Public Class FrmMain
                 pickStAR.Value = pickedDte
                 NegPos.Checked = (InCallFormData.ComboOne = 1)
             Else
-                OpenForm(0, True)
+                OpenForm(FormID.Transaction_Types, True)
             End If
         Catch ex As Exception
             MsgBox(ex.Message)
@@ -262,7 +262,7 @@ Partial Public Class FrmMain
 
         ' Every validation failure jumps here, and so does the path after an exception, so the
         ' view returns to form 0 whether or not the update ran.
-        OpenForm(0, True)
+        OpenForm(FormID.Transaction_Types, True)
 
     End Sub
 
@@ -281,7 +281,7 @@ Partial Public Class FrmMain
 
                 For i As Integer = 0 To UBound(Manage) - 1
                     If Manage(i).FormName = FormActive Then
-                        InCallFormData2.CollingFormID = Manage(i).Index
+                        InCallFormData2.CallingFormID = Manage(i).Index
                         Exit For
                     End If
                 Next
@@ -293,7 +293,7 @@ Partial Public Class FrmMain
                 InCallFormData = New InCallFormDataTemplate
                 For i As Integer = 0 To UBound(Manage) - 1
                     If Manage(i).FormName = FormActive Then
-                        InCallFormData.CollingFormID = Manage(i).Index
+                        InCallFormData.CallingFormID = Manage(i).Index
                         Exit For
                     End If
                 Next
@@ -305,7 +305,7 @@ Partial Public Class FrmMain
 
             'temporarily store the data
             SelBudLine = 0
-            OpenForm(10, False)
+            OpenForm(FormID.Add_Budget, False)
             Me.BudTxt.Text = ""
             ImageSelect.Items.SelectedIndex = 1
 
@@ -454,7 +454,7 @@ Partial Public Class FrmMain
 
     Private Sub OpenEditTransactionType(ByVal sender As Object, ByVal e As System.EventArgs)
         SelTrLine = MyGrid.LineDataIndex
-        OpenForm(2, False)
+        OpenForm(FormID.Edit_Transaction, False)
 
         CnSQL.Open()
 
@@ -506,7 +506,7 @@ Partial Public Class FrmMain
 
     Private Sub OpenNewTransactionType(ByVal sender As Object, ByVal e As System.EventArgs)
         SelTrLine = 0
-        OpenForm(1, False)
+        OpenForm(FormID.Add_Transaction, False)
         MyTxt1.Text = ""
         ' Setting -1 clears both combos, so a save without choosing stores -1 for budget or type.
         BudCmb.SelectedIndex = -1
