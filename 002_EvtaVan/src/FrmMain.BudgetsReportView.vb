@@ -23,16 +23,16 @@ Partial Public Class FrmMain
 	Private Sub RpAcc11_AfterCheck(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles RpAcc11.AfterCheck
 		Dim check As Boolean
 		Dim topAcc As TreeNode
-		Dim dishExist As Integer
+		Dim parentIndex As Integer
 		' Checks set in code (the load's and this handler's own) raise AfterCheck again here; only
 		' the user's ticks are handled, once, or the flips below would recurse without end.
 		Static busy As Boolean
 		If busy Or e.Action = TreeViewAction.Unknown Then Exit Sub
 		busy = True
 		If IsNothing(e.Node.Parent) Then
-			dishExist = -1
+			parentIndex = -1
 		Else
-			dishExist = e.Node.Parent.Index
+			parentIndex = e.Node.Parent.Index
 		End If
 		For Each t As TreeNode In RpAcc11.Nodes
 			' A root node whose text starts with the AccBalAllAccs text must exist, or topAcc
@@ -44,7 +44,7 @@ Partial Public Class FrmMain
 		Next
 		' Only the top account node and nodes whose parent's index equals the top node's index
 		' keep a user's check; any other node's check is flipped straight back.
-		If dishExist <> topAcc.Index And e.Node IsNot topAcc Then
+		If parentIndex <> topAcc.Index And e.Node IsNot topAcc Then
 			If Not e.Node.Checked Then
 				e.Node.Checked = True
 			Else

@@ -36,7 +36,7 @@ Partial Public Class FrmMain
         Catch ex As Exception
             MessageBox.Show(ex.Message & " - DetermineDisplayPeriod")
         End Try
-        conNected = True
+        Connected = True
         Connection.EndLoad = True
     End Sub
 

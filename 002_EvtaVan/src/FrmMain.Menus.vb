@@ -34,14 +34,14 @@ Partial Public Class FrmMain
         ''' Clear resets every field except FieldDte, which keeps its last value. The constructor
         ''' also leaves FieldDte at the default Date.
         ''' </summary>
-        Function Clear()
+        Sub Clear()
             Me.CallingFormID = 0
             Me.FieldOne = ""
             Me.FieldTwo = ""
             Me.ComboOne = 0
             Me.ComboTwo = 0
 
-        End Function
+        End Sub
     End Class
 
     Private Structure Balances
@@ -297,15 +297,15 @@ Partial Public Class FrmMain
                 '   ACTUALISATION DES DONNEES DES REGISTRES
                 '*************************************************
 
-                If conNected = True Then
+                If Connected = True Then
                     ' ActiveDate is already set to today, so if the recurring run throws, the
                     ' error is shown and the run is not retried until the date changes.
                     Try
                         Execute_Recurring()
 
-                        ' The register is rebuilt only when the journal is the open view and aDded
+                        ' The register is rebuilt only when the journal is the open view and Added
                         ' is True. Clear comes before Fill, which comes before the journal reload.
-                        If FormActive = "Journal_Fact" And aDded = True Then
+                        If FormActive = "Journal_Fact" And Added = True Then
                             Register_Clear()
                             Fill_Register()
                             Journal_Fact_Load(AccountSelected, SortJFstr)
@@ -423,7 +423,7 @@ Partial Public Class FrmMain
     End Class
 
     Private Sub NavPan_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles NavPan.Paint
-        Dim shADowBrush As New SolidBrush(Color.GreenYellow)
+        Dim shadowBrush As New SolidBrush(Color.GreenYellow)
         Dim brush As New SolidBrush(Color.Gold)
 
         Dim g As Graphics = e.Graphics
@@ -438,9 +438,9 @@ Partial Public Class FrmMain
         End While
         ' The header is drawn in GreenYellow and the balance in Gold. Both are right-aligned
         ' through StringPosition.
-        g.DrawString(BalHeadLab.Text, BalHeadLab.Font, shADowBrush, BalHeadLab.Left + BalHeadLab.StringPosition, BalHeadLab.Top)
+        g.DrawString(BalHeadLab.Text, BalHeadLab.Font, shadowBrush, BalHeadLab.Left + BalHeadLab.StringPosition, BalHeadLab.Top)
         g.DrawString(BalLab.Text, BalLab.Font, brush, BalLab.Left + BalLab.StringPosition, BalLab.Top)
-        shADowBrush.Dispose()
+        shadowBrush.Dispose()
         brush.Dispose()
     End Sub
 
@@ -473,7 +473,7 @@ Partial Public Class FrmMain
 
 #Region " writeHideTotals "
 
-    Private Sub writeHideTotals(ByVal vAlue As String)
+    Private Sub writeHideTotals(ByVal value As String)
         Dim R As RegistryKey
         Try
             ' The key is created first if needed, then reopened writable before HideTotals is
@@ -481,7 +481,7 @@ Partial Public Class FrmMain
             R = Registry.LocalMachine.CreateSubKey("SOFTWARE\EVRAFEN\EvtaVan")
             R.Dispose()
             R = Registry.LocalMachine.OpenSubKey("SOFTWARE\EVRAFEN\EvtaVan", True)
-            R.SetValue("HideTotals", vAlue)
+            R.SetValue("HideTotals", value)
             R.Dispose()
         Catch Ex As Exception
             MsgBox(Ex.Message)

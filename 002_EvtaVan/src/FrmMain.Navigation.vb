@@ -259,7 +259,7 @@ Partial Public Class FrmMain
         End Set
     End Property
 
-    Private Function OpenForm(ByVal index As Integer, ByVal ShowNavigation As Boolean)
+    Private Sub OpenForm(ByVal index As Integer, ByVal ShowNavigation As Boolean)
 
 
         Cursor.Current = Cursors.WaitCursor
@@ -317,11 +317,11 @@ Partial Public Class FrmMain
                 End If
             End If
         Next
-        Call ShPne(ShowNavigation)
+        Call ShowNavPanel(ShowNavigation)
         ShowNav = ShowNavigation
 
         Cursor.Current = Cursors.Default
-    End Function
+    End Sub
 
     Private Sub Activate_Deactivate(ByVal FormName As String)
         Select Case FormName
@@ -432,7 +432,7 @@ Partial Public Class FrmMain
 
 #Region "Buttonbar"
 #Region "Show/hide"
-    Private Function ShPne(ByVal value As Boolean)
+    Private Sub ShowNavPanel(ByVal value As Boolean)
 
         If Not ShowNav = value Then
             If value = True Then
@@ -444,7 +444,7 @@ Partial Public Class FrmMain
             End If
         End If
 
-    End Function
+    End Sub
 
 #End Region
 
@@ -526,7 +526,7 @@ Partial Public Class FrmMain
         Return Startup
     End Function
 
-    Private Function WriteStartup(ByVal Startup As Integer)
+    Private Sub WriteStartup(ByVal Startup As Integer)
         Try
             Dim RegKey As OpenNETCF.Win32.RegistryKey
             RegKey = OpenNETCF.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\EVRAFEN\EvtaVan")
@@ -537,7 +537,7 @@ Partial Public Class FrmMain
             MsgBox(ex.Message)
         End Try
 
-    End Function
+    End Sub
 
     Private Sub RegisterStp_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles RegisterStp.Click
         Call WriteStartup(FormID.Register)

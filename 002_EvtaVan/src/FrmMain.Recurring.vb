@@ -26,7 +26,7 @@ Partial Public Class FrmMain
 
         Dim erText As String
 
-        aDded = False
+        Added = False
         Cursor.Current = Cursors.WaitCursor
         Dim trans As SqlCeTransaction
 
@@ -175,7 +175,7 @@ Partial Public Class FrmMain
                     End While
                     reader.Close()
                     If recurrID > 0 Then
-                        ' Exit Try leaves without Commit and without setting aDded. Up to this
+                        ' Exit Try leaves without Commit and without setting Added. Up to this
                         ' point the transaction has only read.
                         Exit Try            'Если такая запись уже есть в БД - выходим из попытки
                     End If
@@ -212,7 +212,7 @@ Partial Public Class FrmMain
                         cmd.ExecuteNonQuery()
                     End If
                     trans.Commit()                            'Подтверждаем транзакцию
-                    aDded = True
+                    Added = True
                 Catch ex As SqlCeException
                     trans.Rollback()
                     MessageBox.Show(ex.Message)
@@ -312,10 +312,10 @@ Partial Public Class FrmMain
         Next                            ' next Recurring transaction
 
         Cursor.Current = Cursors.Default
-        If (aDded) Then
+        If (Added) Then
             MessageBox.Show(Connection.GetControlText("FrmMain", "MsgRecurAdded", Connection.CurrentLang), "Money Expert", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1)
         Else
-            aDded = False
+            Added = False
         End If
 
     End Sub
@@ -460,7 +460,7 @@ Partial Public Class FrmMain
         ' Reposting brings the edited schedule up to today. The register and journal are reloaded
         ' only if new rows were added, and the reload keeps the selected account and sort order.
         Execute_Recurring()
-        If (aDded) Then
+        If (Added) Then
             Register_Clear()
             Fill_Register()
             Journal_Fact_Load(AccountSelected, SortJFstr)

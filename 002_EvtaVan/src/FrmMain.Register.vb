@@ -72,7 +72,7 @@ Partial Public Class FrmMain
         Dim sumOpPeriodAct, OpBalAct, OpDateAct As Decimal
         Dim AccReg As DataColumn
         Dim Del As Integer = -1
-        Dim dateMyB As Date
+        Dim periodStart As Date
         Dim myTp As Integer
         myTp = DetermineDisplayPeriod()
         AccountBalance = Decimal.Zero
@@ -111,16 +111,16 @@ Partial Public Class FrmMain
                 Case Else
                     If myTp = 2 Then
                         'ANUL CURENT
-                        dateMyB = New Date(Now.Year, 1, 1)
+                        periodStart = New Date(Now.Year, 1, 1)
                     ElseIf myTp = 3 Then
                         'LUNA CURENTA
-                        dateMyB = (New Date(Now.Year, Now.Month, 1))
+                        periodStart = (New Date(Now.Year, Now.Month, 1))
                     End If
 
                     ' DataTable filter date literals between # are read in US month/day order
                     ' whatever the device culture, so the period start is formatted MM/dd/yy
                     ' rather than with the local date format.
-                    Rowlist = Ds.Tables("TblRegister").Select("AccountID = " & Account & " AND Dte < #" & dateMyB.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & "#")
+                    Rowlist = Ds.Tables("TblRegister").Select("AccountID = " & Account & " AND Dte < #" & periodStart.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & "#")
                     For Each Row In Rowlist
                         Ds.Tables("TmpRegister").ImportRow(Row)
                     Next
@@ -145,7 +145,7 @@ Partial Public Class FrmMain
 
                     Ds.Tables("TmpRegister").Clear()
 
-                    Rowlist = Ds.Tables("TblRegister").Select("AccountID=" & Account & " AND Dte >=#" & dateMyB.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & "#")
+                    Rowlist = Ds.Tables("TblRegister").Select("AccountID=" & Account & " AND Dte >=#" & periodStart.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture) & "#")
                     For Each Row In Rowlist
                         Ds.Tables("TmpRegister").ImportRow(Row)
                     Next

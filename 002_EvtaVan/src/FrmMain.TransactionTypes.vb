@@ -655,7 +655,7 @@ Partial Public Class FrmMain
 
     End Function
 
-    Private Function WriteDisplayPeriod(ByVal Period As Integer)
+    Private Sub WriteDisplayPeriod(ByVal Period As Integer)
         Try
             ' The key is created first for the same reason as in WriteSelectedAccount, and the
             ' period is stored as text.
@@ -670,7 +670,7 @@ Partial Public Class FrmMain
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
-    End Function
+    End Sub
 
 #End Region
 

@@ -132,7 +132,7 @@ Partial Public Class FrmMain
     Dim AccountSelected As Integer
     Dim AccountBalance As Decimal
     Dim SelLine As Integer
-    Dim aDded As Boolean
+    Dim Added As Boolean
     Dim SortJFstr As String
     Dim inCall As Boolean
     Dim inCall2 As Boolean
@@ -150,7 +150,7 @@ Partial Public Class FrmMain
     Dim DG_Icons() As Bitmap
     Dim ActiveDate As Date
 
-    Dim conNected As Boolean
+    Dim Connected As Boolean
 
 
     Dim asm As [Assembly]

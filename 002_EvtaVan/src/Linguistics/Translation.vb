@@ -45,9 +45,9 @@ Namespace Linguistics
         Inherits CollectionBase
 
         Private iControl As wControl
-        Public Function Add(ByVal Control As wControl)
+        Public Sub Add(ByVal Control As wControl)
             Me.List.Add(Control)
-        End Function
+        End Sub
     End Class
 
     ' Объект wForm - форма  
@@ -90,14 +90,14 @@ Namespace Linguistics
             Dt.Columns.Add(Col)
         End Sub
 
-        Public Function AddControl(ByVal FormName As String, ByVal ControlName As String, ByVal Text As String, ByVal Language As String)
+        Public Sub AddControl(ByVal FormName As String, ByVal ControlName As String, ByVal Text As String, ByVal Language As String)
             Dim newrow As DataRow = Dt.NewRow
             newrow("Form") = FormName
             newrow("Control") = ControlName
             newrow("Text") = Text
             newrow("Language") = Language
             Dt.Rows.Add(newrow)
-        End Function
+        End Sub
         ''' <summary>
         ''' As the default property, this lets callers write Translation(language, form, control).
         ''' </summary>
