@@ -247,7 +247,7 @@ Partial Public Class FrmMain
 
 
     End Sub
-    Private Sub Account_Balances_ToCSV(ByVal export As ExportType)
+    Private Sub Account_Balances_Export(ByVal export As ExportType)
 
         Dim Hnde0, Hnde1, Hnde2 As Xml.XmlNode
         Dim saveFileDialog1 As System.Windows.Forms.SaveFileDialog

@@ -7,7 +7,7 @@ Partial Public Class FrmMain
 
 #Region "Events"
 
-    Private Sub Account_1_1_ToCSV(ByVal export As ExportType)
+    Private Sub Account_1_1_Export(ByVal export As ExportType)
 
         '  Exports the account balance tree held in xmlDoc to an XML, CSV or HTML file.
 

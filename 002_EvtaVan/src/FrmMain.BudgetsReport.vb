@@ -323,7 +323,7 @@ Partial Public Class FrmMain
     ''' Reads the xmlDoc built by RP_Budgets_Load, so that method has to run first. ChildNodes(0) is
     ''' the root element, because no declaration is added before it.
     ''' </summary>
-    Private Sub RP_Budgets_ToCSV(ByVal export As ExportType)
+    Private Sub RP_Budgets_Export(ByVal export As ExportType)
         Select Case export
             Case ExportType.XML
                 Dim SaveXML As New SaveFileDialog

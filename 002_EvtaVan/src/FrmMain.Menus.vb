@@ -122,39 +122,39 @@ Partial Public Class FrmMain
     End Sub
 
     ''' <summary>
-    ''' All three export handlers pass the format to the same ...ToCSV method. Views outside these
+    ''' All three export handlers pass the format to the same ..._Export method. Views outside these
     ''' three do nothing.
     ''' </summary>
     Private Sub ItmCSVexport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ItmCSVexport.Click
         Select Case Me.FormActive
             Case "Account_1_1"
-                Me.Account_1_1_ToCSV(ExportType.CSV)
+                Me.Account_1_1_Export(ExportType.CSV)
             Case "Account_Balances"
-                Me.Account_Balances_ToCSV(ExportType.CSV)
+                Me.Account_Balances_Export(ExportType.CSV)
             Case "RP_Budgets"
-                Me.RP_Budgets_ToCSV(ExportType.CSV)
+                Me.RP_Budgets_Export(ExportType.CSV)
         End Select
     End Sub
 
     Private Sub ItmHTMexport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ItmHTMexport.Click
         Select Case Me.FormActive
             Case "Account_1_1"
-                Me.Account_1_1_ToCSV(ExportType.HTML)
+                Me.Account_1_1_Export(ExportType.HTML)
             Case "Account_Balances"
-                Me.Account_Balances_ToCSV(ExportType.HTML)
+                Me.Account_Balances_Export(ExportType.HTML)
             Case "RP_Budgets"
-                Me.RP_Budgets_ToCSV(ExportType.HTML)
+                Me.RP_Budgets_Export(ExportType.HTML)
         End Select
     End Sub
 
     Private Sub ItmXMLexport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ItmXMLexport.Click
         Select Case Me.FormActive
             Case "Account_1_1"
-                Me.Account_1_1_ToCSV(ExportType.XML)
+                Me.Account_1_1_Export(ExportType.XML)
             Case "Account_Balances"
-                Me.Account_Balances_ToCSV(ExportType.XML)
+                Me.Account_Balances_Export(ExportType.XML)
             Case "RP_Budgets"
-                Me.RP_Budgets_ToCSV(ExportType.XML)
+                Me.RP_Budgets_Export(ExportType.XML)
         End Select
     End Sub
 
