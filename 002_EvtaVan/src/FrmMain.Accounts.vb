@@ -20,7 +20,6 @@ Partial Public Class FrmMain
     Private Sub JF_EditRecord()
         MJF = New EVRAFEN.Utilities.Transaction
         Dim sum As String
-        Dim temp_trans As Integer
         Dim JFDate As String
         Dim sql As String
         Try
@@ -30,9 +29,7 @@ Partial Public Class FrmMain
             ' CONVERT(DATETIME) has to read it in.
             JFDate = pickStAR.Value.ToString("MM/dd/yy", Globalization.CultureInfo.InvariantCulture)
             Try
-                temp_trans = CType(TransCmb.SelectedItem, EVRAFEN.Utilities.ListItem).ID
-
-                MJF.Trans = temp_trans
+                MJF.Trans = CType(TransCmb.SelectedItem, EVRAFEN.Utilities.ListItem).ID
 
             Catch ex As Exception
                 ' An empty or unreadable transaction selection becomes -1. The isError check below
@@ -199,11 +196,11 @@ Partial Public Class FrmMain
             tmpCount = 0
             Do While tmpDataRead.Read
                 AccGrid.AddLine(tmpCount, CInt(tmpDataRead("AccID")))
-                AccGrid.AddItem((CStr(tmpDataRead("AccDescr"))), 0, tmpCount, False)
+                AccGrid.AddItem(CStr(tmpDataRead("AccDescr")), 0, tmpCount, False)
 
                 ' The "N" format adds group separators and two decimals. OpenEditAccount parses
                 ' this text back through NumberToNumbTxtBox.
-                AccGrid.AddItem((Format(tmpDataRead("OpBal"), "N")), 1, tmpCount, False)
+                AccGrid.AddItem(Format(tmpDataRead("OpBal"), "N"), 1, tmpCount, False)
                 If tmpDataRead("AccID") = SelAccLine Then
                     tmpSelectedLine = tmpCount
                 End If

@@ -75,7 +75,7 @@ Partial Public Class FrmMain
 				Total = 0 : Me.Period = 0
 				For i As Integer = 0 To UBound(arrB)
 					Total += arrB(i).totalBalance
-					Me.Period += CType(arrB(i).Balance, Decimal)
+					Me.Period += arrB(i).Balance
 				Next
 			Else
 				Total = 0 : Me.Period = 0
@@ -99,10 +99,10 @@ Partial Public Class FrmMain
 					' arrB(i) must line up with topAcc.Nodes(i), since a child's position picks
 					' its balance entry.
 					Total -= arrB(e.Node.Index).totalBalance
-					Me.Period -= CType(arrB(e.Node.Index).Balance, Decimal)
+					Me.Period -= arrB(e.Node.Index).Balance
 				Else
 					Total += arrB(e.Node.Index).totalBalance
-					Me.Period += CType(arrB(e.Node.Index).Balance, Decimal)
+					Me.Period += arrB(e.Node.Index).Balance
 				End If
 				' Grandchildren follow their parent's state.
 				For Each t As TreeNode In e.Node.Nodes

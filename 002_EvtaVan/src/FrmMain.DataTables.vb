@@ -343,10 +343,7 @@ Partial Public Class FrmMain
 
         Catch ex2 As SqlCeException
 
-            Dim myM2 As SqlCeException
-
-            myM2 = CType(ex2, SqlCeException)
-            MsgBox(myM2.Message)
+            MsgBox(ex2.Message)
 
         Catch ex3 As Exception
 
@@ -386,8 +383,7 @@ Partial Public Class FrmMain
             cmd.Dispose()
             AccountsFilled = True
         Catch ex2 As SqlCeException
-            Dim myM2 As SqlCeException = CType(ex2, SqlCeException)
-            MsgBox(myM2.Message)
+            MsgBox(ex2.Message)
         Catch ex3 As Exception
             MsgBox(ex3.Message)
         Finally
@@ -426,10 +422,7 @@ Partial Public Class FrmMain
 
         Catch ex2 As SqlCeException
 
-            Dim myM2 As SqlCeException
-
-            myM2 = CType(ex2, SqlCeException)
-            MsgBox(myM2.Message)
+            MsgBox(ex2.Message)
 
         Catch ex3 As Exception
 
@@ -469,8 +462,7 @@ Partial Public Class FrmMain
             ' As in the other fills; Fill_Recurrings sets no flag.
             BudgetsFilled = True
         Catch ex2 As SqlCeException
-            Dim myM2 As SqlCeException = CType(ex2, SqlCeException)
-            MsgBox(myM2.Message)
+            MsgBox(ex2.Message)
         Catch ex3 As Exception
             MsgBox(ex3.Message)
         Finally
@@ -508,10 +500,7 @@ Partial Public Class FrmMain
 
         Catch ex2 As SqlCeException
 
-            Dim myM2 As SqlCeException
-
-            myM2 = CType(ex2, SqlCeException)
-            MsgBox(myM2.Message)
+            MsgBox(ex2.Message)
 
         Catch ex3 As Exception
 
