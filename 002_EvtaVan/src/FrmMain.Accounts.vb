@@ -230,7 +230,7 @@ Partial Public Class FrmMain
             Dim tmpTrans As SqlCeTransaction
             Dim AccNumber As Integer
 
-            Dim RowsOFELT() As DataRow
+            Dim TransferRows() As DataRow
             Dim SingleRow As DataRow
             Dim OtherSQLCmd As String
 
@@ -238,8 +238,8 @@ Partial Public Class FrmMain
             Try
                 CnSQL.Open()
                 'First Delete All Transfers to this account
-                RowsOFELT = Ds.Tables("TblRegister").Select("AccountID = " & AccNumber & " AND TransferID <> 0")
-                For Each SingleRow In RowsOFELT
+                TransferRows = Ds.Tables("TblRegister").Select("AccountID = " & AccNumber & " AND TransferID <> 0")
+                For Each SingleRow In TransferRows
                     OtherSQLCmd = "DELETE FROM TblRegister WHERE TransferID = " & SingleRow("TransferID")
                     tmpCmd = New SqlCeCommand(OtherSQLCmd, CnSQL)
                     tmpCmd.ExecuteNonQuery()

@@ -84,14 +84,14 @@ Partial Public Class FrmMain
             Dim regFromD As Date               ' - дата начала регулярной операции
             Dim rEndT As Date                 ' - дата завершения регулярной операции
             Dim regLastD As Date               ' - дата последнего выполнения регулярной операции
-            Dim Untis As String                ' - единицы периодичности (numberOf)
-            Dim UntisYy As Integer             ' - величина периодичности (Untis)
+            Dim Units As String                ' - единицы периодичности (Units)
+            Dim NumberOf As Integer             ' - величина периодичности (NumberOf)
             Dim toDate As Date                 ' - текущая дата
             regFromD = recs(i).Starts
             rEndT = recs(i).Ends
             regLastD = recs(i).ExecutedUpTo
-            Untis = SqlPeriodicitySplit(recs(i).Periodicity).Units
-            UntisYy = SqlPeriodicitySplit(recs(i).Periodicity).NumberOf
+            Units = SqlPeriodicitySplit(recs(i).Periodicity).Units
+            NumberOf = SqlPeriodicitySplit(recs(i).Periodicity).NumberOf
             'If End day after today - run untill Now()
             'If End day before today - run untill End
             If rEndT > Now() Then
@@ -101,7 +101,7 @@ Partial Public Class FrmMain
                 toDate = rEndT
             End If
 
-            Select Case Untis
+            Select Case Units
                 Case "Days"
                     Times = DateDiff(DateInterval.Day, regLastD, toDate)
                 Case "Weeks"
@@ -115,32 +115,32 @@ Partial Public Class FrmMain
                     Times = DateDiff(DateInterval.Year, regLastD, toDate)
             End Select
 
-            ' The array is sized before Times is divided by UntisYy, so it is never smaller than
+            ' The array is sized before Times is divided by NumberOf, so it is never smaller than
             ' the steps filled below.
             ReDim Preserve dates(Times + 1)
 
             Dim tmpdate As Date                ' - дата следующего выполнения регулярной операции (в цикле переменная)
             tmpdate = regLastD
             ' Example: last run 1 Jan, toDate 15 Mar, every 2 months. DateDiff gives 2, and 2 \ 2
-            ' = 1, so dates holds 1 Jan and 1 Mar. UntisYy must be at least 1 here.
-            Times = Times \ UntisYy
+            ' = 1, so dates holds 1 Jan and 1 Mar. NumberOf must be at least 1 here.
+            Times = Times \ NumberOf
 
             'заполняем массив даты
             For X = 0 To Times
                 'Если шаг не первый
                 If X <> 0 Then
-                    Select Case Untis
+                    Select Case Units
                         Case "Days"
-                            tmpdate = tmpdate.AddDays(UntisYy)
+                            tmpdate = tmpdate.AddDays(NumberOf)
                         Case "Weeks"
-                            tmpdate = tmpdate.AddDays(UntisYy * 7)
+                            tmpdate = tmpdate.AddDays(NumberOf * 7)
                         Case "Months"
                             ' AddMonths clamps to the last day of the month, and later steps start
                             ' from the clamped date: 31 Jan plus one month gives 28 Feb, then 28
                             ' Mar, not 31 Mar.
-                            tmpdate = tmpdate.AddMonths(UntisYy)
+                            tmpdate = tmpdate.AddMonths(NumberOf)
                         Case "Years"
-                            tmpdate = tmpdate.AddYears(UntisYy)
+                            tmpdate = tmpdate.AddYears(NumberOf)
                     End Select
 
                 End If
@@ -254,21 +254,21 @@ Partial Public Class FrmMain
                 While reader.Read        ' Here must be only 1 record
                     ' The schedule counts as run out when the next step after ExecutedUpTo would
                     ' fall past Ends.
-                    Select Case Untis
+                    Select Case Units
                         Case "Days"
-                            If CDate(reader("ExecutedUpTo")).AddDays(UntisYy) > CDate(reader("Ends")) Then
+                            If CDate(reader("ExecutedUpTo")).AddDays(NumberOf) > CDate(reader("Ends")) Then
                                 updat = True
                             End If
                         Case "Weeks"
-                            If CDate(reader("ExecutedUpTo")).AddDays(UntisYy * 7) > CDate(reader("Ends")) Then
+                            If CDate(reader("ExecutedUpTo")).AddDays(NumberOf * 7) > CDate(reader("Ends")) Then
                                 updat = True
                             End If
                         Case "Months"
-                            If CDate(reader("ExecutedUpTo")).AddMonths(UntisYy) > CDate(reader("Ends")) Then
+                            If CDate(reader("ExecutedUpTo")).AddMonths(NumberOf) > CDate(reader("Ends")) Then
                                 updat = True
                             End If
                         Case "Years"
-                            If CDate(reader("ExecutedUpTo")).AddYears(UntisYy) > CDate(reader("Ends")) Then
+                            If CDate(reader("ExecutedUpTo")).AddYears(NumberOf) > CDate(reader("Ends")) Then
                                 updat = True
                             End If
                     End Select
@@ -433,9 +433,9 @@ Partial Public Class FrmMain
             End If
             recForm.Dispose()
             Dim Units As String
-            Dim UntisYy As Integer
+            Dim NumberOf As Integer
             Units = SqlPeriodicitySplit(periodicityID.ToString).Units
-            UntisYy = SqlPeriodicitySplit(periodicityID.ToString).NumberOf
+            NumberOf = SqlPeriodicitySplit(periodicityID.ToString).NumberOf
 
             'Update the recurring template
             startD = lastD

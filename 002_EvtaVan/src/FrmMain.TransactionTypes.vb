@@ -346,8 +346,8 @@ Partial Public Class FrmMain
 
             ' The INNER JOIN lists only types whose BudgetID matches a row in TblBudgets. A type
             ' saved with BudgetID -1, or whose budget is gone, does not appear.
-            Dim Boodschap As String = "SELECT a.TransID, a.TransDescr, a.TransType, b.IconID FROM TblTransactionTypes a INNER JOIN TblBudgets b ON a.BudgetID = b.BudID ORDER BY a.TransDescr"
-            Dim Cmd As New SqlCeCommand(Boodschap, CnSQL)
+            Dim Query As String = "SELECT a.TransID, a.TransDescr, a.TransType, b.IconID FROM TblTransactionTypes a INNER JOIN TblBudgets b ON a.BudgetID = b.BudID ORDER BY a.TransDescr"
+            Dim Cmd As New SqlCeCommand(Query, CnSQL)
             Dim Reader As SqlCeDataReader
             Reader = Cmd.ExecuteReader
             MyGrid.Clear()
