@@ -14,7 +14,7 @@ Partial Public Class FrmMain
     ''' transaction type.
     ''' </summary>
     Private Sub RP_Budgets_Load(ByVal Transac As Boolean)
-        Dim OpSum, Exp, Inc, CalcD0BAL, CalcDBAL, CalcOpDBAL As Decimal
+        Dim Exp, Inc, CalcD0BAL, CalcDBAL, CalcOpDBAL As Decimal
         Dim i2, BudOpSum, BudSum As Decimal
 
         Dim threeLvlItem As XmlNode

@@ -68,9 +68,8 @@ Partial Public Class FrmMain
     Private Sub Journal_Fact_Load(ByVal Account As Integer, ByVal Sorting As String)
         Dim Rowlist() As DataRow
         Dim Row As DataRow
-        Dim i, rec As Integer
-        Dim sumOpPeriodAct, OpBalAct, OpDateAct As Decimal
-        Dim AccReg As DataColumn
+        Dim rec As Integer
+        Dim sumOpPeriodAct, OpBalAct As Decimal
         Dim Del As Integer = -1
         Dim periodStart As Date
         Dim myTp As Integer
@@ -297,8 +296,6 @@ Partial Public Class FrmMain
         If isrecurr AndAlso MessageBox.Show(GetControlText("FrmMain", "JFMsgDelRecRecur", CurrentLang), "Money Expert", MessageBoxButtons.YesNo, MessageBoxIcon.Hand, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.Yes Then
             ' Reached only when the user confirms deleting the whole series. Answering No falls
             ' through to the single or transfer delete below.
-            Dim IDrecurr As Integer
-            Dim IDReg As Integer
             Dim theTrans As SqlCeTransaction
 
             CnSQL.Open()
@@ -388,7 +385,7 @@ Partial Public Class FrmMain
     End Sub
     Private Function NumberToNumbTxtBox(ByVal value As Decimal) As NumberTxt
 
-        Dim valueBef, valueAft As String
+        Dim valueAft As String
         Dim resStruct As NumberTxt
         ' The sum is rounded to the two decimals that NumericTextBox shows, whatever its scale
         ' (money comes back from mf.sdf with four).

@@ -16,12 +16,12 @@ Partial Public Class FrmMain
 
     Private Sub OpenEditTransaction(ByVal sender As Object, ByVal e As EventArgs)
         Dim SQLstr As String
-        Dim cmd, cmd2 As SqlCeCommand
+        Dim cmd As SqlCeCommand
         Dim edr As SqlCeDataReader
         Dim LI As EVRAFEN.Utilities.ListItem
         SelLine = JFGrid.LineDataIndex
         Dim DSTo As Date
-        Dim sumSelect, TransferID, TransferDestID, TransType As Integer
+        Dim TransferID, TransType As Integer
         Try
             Connection.CnSQL.Open()
             SQLstr = "SELECT a.TransType, b.TransferID FROM TblTransactionTypes a INNER JOIN TblRegister b ON a.TransID = b.TransactionType WHERE b.RegID = ?"

@@ -147,8 +147,6 @@ Public Class FrmRecurringAdd
     ''' here must set that flag.
     ''' </summary>
     Private Sub FrmRecurringAdd_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
-        Dim hours_cal As New System.Globalization.CultureInfo("en-US", False)
-        Dim firstLanguageProvider As System.Globalization.DateTimeFormatInfo = hours_cal.DateTimeFormat
         Dim StDate, EndDate As Date
         StDate = Me.pickStAR.Value
         EndDate = Me.pickEnAR.Value
