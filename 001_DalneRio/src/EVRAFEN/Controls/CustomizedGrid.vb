@@ -180,7 +180,7 @@ Namespace EVRAFEN.Controls
                 Dim AltLineBrush As New SolidBrush(Me.AltColor)
                 Dim CurBrush As SolidBrush = AltLineBrush
                 Dim TextLeft As Integer
-                Dim PaintedLin As Integer
+                Dim PaintedLineTop As Integer
                 Dim BorderPen As New Pen(Color.Gray)
                 Dim TextBr As New SolidBrush(Me.TextColor)
 
@@ -208,7 +208,7 @@ Namespace EVRAFEN.Controls
                 If Me.DisplayHeaders = True Then
                     ' Header height is 17 pixels, so rows begin below it. Without headers they
                     ' begin at 0.
-                    PaintedLin = 17
+                    PaintedLineTop = 17
                     For i = 0 To UBound(Me.Column)
                         ' This is the horizontal scroll walk. Only the first column is shifted by
                         ' LeftPad. Each later column starts where the previous drawn width ended.
@@ -274,7 +274,7 @@ Namespace EVRAFEN.Controls
                     If Item(j).LineIndex <> Me.FirstLineToDisplay Then
                         If j <> 0 Then
                             If Me.Item(j).LineIndex <> Me.Item(j - 1).LineIndex Then
-                                PaintedLin = PaintedLin + Me.Hgt
+                                PaintedLineTop = PaintedLineTop + Me.Hgt
                             End If
                         End If
                     End If
@@ -296,7 +296,7 @@ Namespace EVRAFEN.Controls
                             Overflow = 0
                         End If
                     End If
-                    Dim Cell As New Rectangle(StartPos, PaintedLin, ItemWidth, Me.Hgt)
+                    Dim Cell As New Rectangle(StartPos, PaintedLineTop, ItemWidth, Me.Hgt)
                     ' For the selected line the fill is drawn after the border, so the selection
                     ' colour covers the grey cell border.
                     If Me.Item(j).LineIndex = Me.SelectedLine Then
