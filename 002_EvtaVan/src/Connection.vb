@@ -155,19 +155,11 @@ Module Connection
         Dim Line As String
         Dim sfile As StreamReader
         Dim TempStruct As LngData
-        Dim form As String
-        Dim control As String
-        Dim text As String
-        Dim language As String
         sfile = File.OpenText(MyPath + "\Language.txt")
         While (sfile.Peek <> -1)
             Line = sfile.ReadLine()
             TempStruct = Decode(Line, Delimiter)
-            form = TempStruct.Form
-            control = TempStruct.Control
-            text = TempStruct.Text
-            language = TempStruct.Language
-            Translation.AddControl(form, control, text, language)
+            Translation.AddControl(TempStruct.Form, TempStruct.Control, TempStruct.Text, TempStruct.Language)
         End While
         sfile.Close()
     End Sub
@@ -178,8 +170,7 @@ Module Connection
     Public Function GetControlText(ByVal form As String, ByVal control As String, ByVal language As Linguistics.Languages) As String
         ' Получаем значение локализованной строки 
         ' для указанного объекта из объекта Translation 
-        Dim Str As String = Translation(language, form, control)
-        Return Str
+        Return Translation(language, form, control)
     End Function
 
     ''' <summary>

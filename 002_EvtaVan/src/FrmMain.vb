@@ -55,8 +55,6 @@ Partial Public Class FrmMain
         Dim si() As Byte
         Dim ReturnValue As Integer
 
-        Dim id As Int32 = -1
-
         ' Creates a buffer locally so the native call always gets a ProcessInfo. Because pi is
         ' passed ByVal, a caller that passed Nothing still holds Nothing afterwards and cannot
         ' read the new handles.
@@ -64,9 +62,6 @@ Partial Public Class FrmMain
         ' The VB bound is inclusive, so this gives 129 zeroed bytes (indices 0 to 128) for the
         ' startup-info argument.
         ReDim si(128)
-
-        Dim i As Integer = 0
-
 
         ' Argument order must match the declaration above: null attributes, no handle inheritance
         ' (0), flags &H0, and null environment and directory.
