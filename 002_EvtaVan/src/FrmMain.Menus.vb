@@ -249,8 +249,8 @@ Partial Public Class FrmMain
             Case "Transaction_Types"
                 OpenNewTransactionType(B, E2)
             Case "Journal_Fact"
-                ' An AccountSelected of 0 means no account is chosen. The user is offered the new account form
-                ' instead of a new transaction.
+                ' An AccountSelected of 0 means no account is chosen. The user is offered the new
+                ' account form instead of a new transaction.
                 If AccountSelected = 0 Then
                     If MessageBox.Show(GetControlText("FrmMain", "MsgNoSelAcc", CurrentLang), "Money Expert", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = DialogResult.Yes Then
                         Me.OpenForm(FormID.Add_Account, True)
